@@ -81,7 +81,7 @@ Partial Public Class WDPRemoteControlPDA
 
 #Region " Vibrator Ansteuerung "
 
-    Private Shared Sub SetVibrate(ByVal state As Boolean)
+    Friend Shared Sub SetVibrate(ByVal state As Boolean)
         Dim nledSettings As NLED_SETTINGS_INFO
         nledSettings = New NLED_SETTINGS_INFO()
         nledSettings.LedNum = 1
@@ -465,7 +465,7 @@ Partial Public Class WDPRemoteControlPDA
         myLogFont.ClipPrecision = Microsoft.WindowsCE.Forms.LogFontClipPrecision.Default
         myLogFont.Quality = Microsoft.WindowsCE.Forms.LogFontQuality.Default
         myLogFont.PitchAndFamily = Microsoft.WindowsCE.Forms.LogFontPitchAndFamily.Default
-        FontVert = Font.FromLogFont(myLogFont)
+        FontVert = FontFromLogFont(myLogFont)
 
         Dim myLogFont2 As New Microsoft.WindowsCE.Forms.LogFont()
         myLogFont2.Height = Fix(-10 * WDPRemotePDAModul.ZoomFaktor / WDPRemotePDAModul.ZoomStufe)
@@ -477,12 +477,12 @@ Partial Public Class WDPRemoteControlPDA
         myLogFont2.ClipPrecision = Microsoft.WindowsCE.Forms.LogFontClipPrecision.Default
         myLogFont2.Quality = Microsoft.WindowsCE.Forms.LogFontQuality.Default
         myLogFont2.PitchAndFamily = Microsoft.WindowsCE.Forms.LogFontPitchAndFamily.Default
-        Font12 = Font.FromLogFont(myLogFont2)
+        Font12 = FontFromLogFont(myLogFont2)
 
         ' Font12 has already been created from this LogFont, so only Font14 gets the larger
         ' height.
         myLogFont2.Height = Fix(-11 * WDPRemotePDAModul.ZoomFaktor / WDPRemotePDAModul.ZoomStufe)
-        Font14 = Font.FromLogFont(myLogFont2)
+        Font14 = FontFromLogFont(myLogFont2)
     End Sub
 
     Private Sub SetProgressWindow(ByVal Message As String, Optional ByVal Max As Integer = 0)

@@ -2,8 +2,6 @@ Partial Public Class WDPRemoteControlPDA
     Inherits System.Windows.Forms.Form
 
 
-    Private Const GRAD_TO_RADIANS As Double = 0.017453292522222223
-
     ''' <summary>
     ''' The scroll maximum is the number of cells beyond what fits on picKeyB at the current zoom,
     ''' never below 0. Example: 40 rows, height 240 and ZoomFaktor 16 give 15 visible rows and a

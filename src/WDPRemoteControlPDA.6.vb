@@ -297,7 +297,7 @@ Partial Public Class WDPRemoteControlPDA
             e.Graphics.DrawImage(mBitmap, New Rectangle(panelTab.Width / 5 * 3 - (mBitmap.Width * Scale) / 2, panelTab.Height / 2 - (mBitmap.Height * Scale) / 2, mBitmap.Width * Scale, mBitmap.Height * Scale), 0, 0, mBitmap.Width, mBitmap.Height, GraphicsUnit.Pixel, iAttributes)
             ' Drawn before the task icon, so the icon paints over the red area.
             If Me.lstTask.Items.Count > 0 Then
-                e.Graphics.FillRectangle(New SolidBrush(Color.Red), panelTab.Width / 5 * 4 - (mBitmap.Width * Scale) / 2 - 1, panelTab.Height / 2 - (mBitmap.Height * Scale) / 2 - 1, mBitmap.Width * Scale + 2, mBitmap.Height * Scale + 2)
+                e.Graphics.FillRectangle(New SolidBrush(Color.Red), CSng(panelTab.Width / 5 * 4 - (mBitmap.Width * Scale) / 2 - 1), CSng(panelTab.Height / 2 - (mBitmap.Height * Scale) / 2 - 1), CSng(mBitmap.Width * Scale + 2), CSng(mBitmap.Height * Scale + 2))
             End If
 
             'Task
@@ -320,7 +320,7 @@ Partial Public Class WDPRemoteControlPDA
             mBitmap = My.Resources.rmk
             e.Graphics.DrawImage(mBitmap, New Rectangle(panelTab.Width / 2 - mBitmap.Width / 2 * Scale, panelTab.Height / 5 * 3 - mBitmap.Height / 2 * Scale, mBitmap.Width * Scale, mBitmap.Height * Scale), 0, 0, mBitmap.Width, mBitmap.Height, GraphicsUnit.Pixel, iAttributes)
             If Me.lstTask.Items.Count > 0 Then
-                e.Graphics.FillRectangle(New SolidBrush(Color.Red), panelTab.Width / 2 - mBitmap.Width / 2 * Scale - 1, panelTab.Height / 5 * 4 - mBitmap.Height / 2 * Scale - 1, mBitmap.Width * Scale + 2, mBitmap.Height * Scale + 2)
+                e.Graphics.FillRectangle(New SolidBrush(Color.Red), CSng(panelTab.Width / 2 - mBitmap.Width / 2 * Scale - 1), CSng(panelTab.Height / 5 * 4 - mBitmap.Height / 2 * Scale - 1), CSng(mBitmap.Width * Scale + 2), CSng(mBitmap.Height * Scale + 2))
             End If
 
             'Task

@@ -90,7 +90,7 @@ Partial Public Class WDPRemoteControlPDA
                     logfont.Quality = LogFontQuality.AntiAliased
                     logfont.Weight = LogFontWeight.Regular
                     logfont.FaceName = "Tahoma"
-                    fT = Font.FromLogFont(logfont)
+                    fT = FontFromLogFont(logfont)
 
                     fS = New StringFormat
                     fS.Alignment = StringAlignment.Center
@@ -137,14 +137,14 @@ Partial Public Class WDPRemoteControlPDA
 
                         For j As Integer = 0 To 7
                             If (RMKReal(i) And 2 ^ j) > 0 Then
-                                .FillRectangle(bR, rand + ModulLeft + j * ModulWidth + 1, Randzahl + rand + i * ModulHeight + ModulTitle + 1, ModulWidth / 2, ModulHeight - rand - rand - ModulTitle - ModulTitle - 1)
+                                .FillRectangle(bR, CSng(rand + ModulLeft + j * ModulWidth + 1), CSng(Randzahl + rand + i * ModulHeight + ModulTitle + 1), CSng(ModulWidth / 2), CSng(ModulHeight - rand - rand - ModulTitle - ModulTitle - 1))
                             Else
-                                .FillRectangle(bW, rand + ModulLeft + j * ModulWidth + 1, Randzahl + rand + i * ModulHeight + ModulTitle + 1, ModulWidth / 2, ModulHeight - rand - rand - ModulTitle - ModulTitle - 1)
+                                .FillRectangle(bW, CSng(rand + ModulLeft + j * ModulWidth + 1), CSng(Randzahl + rand + i * ModulHeight + ModulTitle + 1), CSng(ModulWidth / 2), CSng(ModulHeight - rand - rand - ModulTitle - ModulTitle - 1))
                             End If
                             If (RMKWDP(i) And 2 ^ j) > 0 Then
-                                .FillRectangle(bR, rand + ModulLeft + j * ModulWidth + ModulWidth / 2, Randzahl + rand + i * ModulHeight + ModulTitle + 1, ModulWidth / 2, ModulHeight - rand - rand - ModulTitle - ModulTitle - 1)
+                                .FillRectangle(bR, CSng(rand + ModulLeft + j * ModulWidth + ModulWidth / 2), CSng(Randzahl + rand + i * ModulHeight + ModulTitle + 1), CSng(ModulWidth / 2), CSng(ModulHeight - rand - rand - ModulTitle - ModulTitle - 1))
                             Else
-                                .FillRectangle(bW, rand + ModulLeft + j * ModulWidth + ModulWidth / 2, Randzahl + rand + i * ModulHeight + ModulTitle + 1, ModulWidth / 2, ModulHeight - rand - rand - ModulTitle - ModulTitle - 1)
+                                .FillRectangle(bW, CSng(rand + ModulLeft + j * ModulWidth + ModulWidth / 2), CSng(Randzahl + rand + i * ModulHeight + ModulTitle + 1), CSng(ModulWidth / 2), CSng(ModulHeight - rand - rand - ModulTitle - ModulTitle - 1))
                             End If
 
                             .DrawRectangle(pB, rand + ModulLeft + j * ModulWidth, Randzahl + rand + i * ModulHeight + ModulTitle, ModulWidth, ModulHeight - rand - rand - ModulTitle - ModulTitle)

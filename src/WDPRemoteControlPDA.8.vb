@@ -41,13 +41,13 @@ Partial Public Class WDPRemoteControlPDA
                         ' from 3 to 5 moves the picture by (3 - 5) * 24 = -48 pixels. The right
                         ' strip is then filled from x = (10 - 2) * 24 = 192, (2 + 2) * 24 = 96
                         ' pixels wide.
-                        grafik.DrawImage(picKeyB.Image, (oldXmin - minX) * ZoomFaktor, (oldYmin - minY) * ZoomFaktor)
+                        grafik.DrawImage(picKeyB.Image, CSng((oldXmin - minX) * ZoomFaktor), CSng((oldYmin - minY) * ZoomFaktor))
 
-                        If minX < oldXmin Then grafik.FillRectangle(farb, 0, 0, (oldXmin - minX) * ZoomFaktor, tabKeyB.Height)
+                        If minX < oldXmin Then grafik.FillRectangle(farb, 0, 0, CSng((oldXmin - minX) * ZoomFaktor), tabKeyB.Height)
 
-                        If maxX > oldXmax Then grafik.FillRectangle(farb, (tabKeyB.Width / ZoomFaktor - (maxX - oldXmax)) * ZoomFaktor, 0, (maxX - oldXmax + 2) * ZoomFaktor, tabKeyB.Height)
-                        If minY < oldYmin Then grafik.FillRectangle(farb, 0, 0, tabKeyB.Width, (oldYmin - minY) * ZoomFaktor)
-                        If maxY > oldYmax Then grafik.FillRectangle(farb, 0, ((tabKeyB.Height / ZoomFaktor) - (maxY - oldYmax)) * ZoomFaktor, tabKeyB.Width, (maxY - oldYmax + 2) * ZoomFaktor)
+                        If maxX > oldXmax Then grafik.FillRectangle(farb, CSng((tabKeyB.Width / ZoomFaktor - (maxX - oldXmax)) * ZoomFaktor), 0, CSng((maxX - oldXmax + 2) * ZoomFaktor), tabKeyB.Height)
+                        If minY < oldYmin Then grafik.FillRectangle(farb, 0, 0, tabKeyB.Width, CSng((oldYmin - minY) * ZoomFaktor))
+                        If maxY > oldYmax Then grafik.FillRectangle(farb, 0, CSng(((tabKeyB.Height / ZoomFaktor) - (maxY - oldYmax)) * ZoomFaktor), tabKeyB.Width, CSng((maxY - oldYmax + 2) * ZoomFaktor))
 
                         ' The loops run to the rounded cell count inclusive, so the extra column
                         ' and row cover a partly visible cell at the right and bottom edges.
@@ -156,7 +156,7 @@ Partial Public Class WDPRemoteControlPDA
                 g.DrawString(MaListAktuell(LineCount + ScrollValue()).Zeile2, font, brush, New RectangleF(3, y_z / 4 * 2 + LineCount * y_z, tabKeyB.Width - VScrollBar1.Width - (3 * 16 * fontsize) - 3, y_z / 2), f)
                 MaSchaltDraw(LineCount, fontsize, y_z, g, attrib, bitMap2, bitMap3, bitMap)
                 If LineCount > 0 Then
-                    g.DrawLine(pen, 0, LineCount * y_z, tabKeyB.Width - VScrollBar1.Width, LineCount * y_z)
+                    g.DrawLine(pen, 0, CSng(LineCount * y_z), CSng(tabKeyB.Width - VScrollBar1.Width), CSng(LineCount * y_z))
                 End If
                 If LineCount + ScrollValue() + 1 > UBound(MaListAktuell) Then Exit For
             Next

@@ -178,13 +178,6 @@ Partial Public Class WDPRemoteControlPDA
     Dim zielMenu As MenuItem
     Dim lokMenu As MenuItem
 
-    Dim switchX As MenuItem
-    Dim switchNOXZ As MenuItem
-    Dim chgBlockDir As MenuItem
-    Dim wendLokOnZNF As MenuItem
-    Dim deleteZugNr As MenuItem
-    Dim setZugNr As MenuItem
-
     ''' <summary>
     ''' -1 stands for no click position, since no real pixel coordinate is negative.
     ''' </summary>

@@ -8,20 +8,8 @@ Imports System.Math
 Imports Microsoft.Win32
 Imports Microsoft.WindowsCE.Forms
 
-Partial Public Class VALVOLIORemoteControlPDA
+Partial Public Class WDPRemoteControlPDA
     Inherits System.Windows.Forms.Form
-
-    Private GbSymbole As Bitmap
-    Private brushText As Brush
-    Private brushBack As Brush
-    Private sf, sf2 As StringFormat
-    Private Font12, Font14 As Font
-    Private FontVert As Font
-
-    Friend WithEvents tabKeyB As System.Windows.Forms.Panel
-    Friend WithEvents VScrollBar1 As System.Windows.Forms.VScrollBar
-    Friend WithEvents picKeyB As System.Windows.Forms.PictureBox
-    Friend WithEvents HScrollBar1 As System.Windows.Forms.HScrollBar
 
     ''' <summary>
     ''' Redraws one plan cell into the layout bitmap. X and Y are the cell position relative to the
@@ -278,7 +266,7 @@ Partial Public Class VALVOLIORemoteControlPDA
                 ' Bits 0 to 9 give the font weight, and bits 10 to 12 give italic, underline and
                 ' strikeout.
                 lf.Weight = CType(ZWx And 1023, LogFontWeight) 'Font bold im logfont
-                F = Font.FromLogFont(lf)
+                F = FontFromLogFont(lf)
 
                 ' Text holds three 3-digit decimal RGB values, then the string to show. For
                 ' example, "255000000Pump" shows "Pump" in red.
