@@ -161,9 +161,9 @@ Partial Public Class WDPRemoteControlPDA
     Private Function GetPicturePart(ByVal SourceImage As Image, ByVal Region As Rectangle) As Bitmap
         Dim CroppedImage As Bitmap
 
-        ' The result is always 16bpp RGB565 and exactly Region's size. Source and destination
+        ' The result is always 32bpp RGB and exactly Region's size. Source and destination
         ' sizes match, so nothing is scaled.
-        CroppedImage = New Bitmap(Region.Width, Region.Height, Imaging.PixelFormat.Format16bppRgb565)
+        CroppedImage = New Bitmap(Region.Width, Region.Height, Imaging.PixelFormat.Format32bppRgb)
 
         Using destGraphic As Graphics = Graphics.FromImage(CroppedImage)
             destGraphic.DrawImage(SourceImage, _
@@ -360,7 +360,7 @@ Partial Public Class WDPRemoteControlPDA
                 ' From here on, errors anywhere in the rest of Load are skipped rather than
                 ' raised.
                 On Error Resume Next
-                GbSymbole = New Bitmap(path & "\gbsymbol.bmp")
+                GbSymbole = New Bitmap(System.IO.Path.Combine(path, "gbsymbol.bmp"))
             End If
 
             SetZoomFaktor()
@@ -399,7 +399,7 @@ Partial Public Class WDPRemoteControlPDA
         Dim iColor As Color = Color.DarkGray
         Dim iPen As New Pen(iColor)
         ' A single bitmap is shared by both the Soll and Ist indicators.
-        Dim HIndicator As New Bitmap(Me.HIndicatorSoll.Width, HIndicatorSoll.Height, Imaging.PixelFormat.Format16bppRgb565)
+        Dim HIndicator As New Bitmap(Me.HIndicatorSoll.Width, HIndicatorSoll.Height, Imaging.PixelFormat.Format32bppRgb)
         Dim destRec1 As New Rectangle(0, 0, Me.HIndicatorSoll.Width, HIndicatorSoll.Height)
         Dim srcRec1 As New Rectangle(0, 0, Me.HIndicatorSoll.Image.Width, Me.HIndicatorSoll.Image.Height)
         Dim destGraphic As Graphics = Graphics.FromImage(HIndicator)

@@ -11,7 +11,7 @@ Partial Public Class WDPRemoteControlPDA
     Inherits System.Windows.Forms.Form
 
     Private Sub SetImageBackGround(ByVal picBox As PictureBox, ByVal Col As Color, ByVal PicPos As PictureBox, ByRef Source As Bitmap)
-        Dim bmp As New Bitmap(picBox.Width, picBox.Height, System.Drawing.Imaging.PixelFormat.Format16bppRgb565)
+        Dim bmp As New Bitmap(picBox.Width, picBox.Height, System.Drawing.Imaging.PixelFormat.Format32bppRgb)
         ' The strip is taken at PicPos's top so the tiles match the background behind that
         ' position.
         Dim r2 As New Rectangle(0, PicPos.Top, Me.picBackGround.Image.Width, picBox.Height)

@@ -180,7 +180,7 @@ Partial Public Class WDPRemoteControlPDA
                                             ' should remove the lock from bmp on tmp dir, otherwieise the bitmaps cannot be deleted automatically 
                                             GC.Collect()
                                         End If
-                                        GbSymbole = New Bitmap(path + "\gbsymbol.bmp")
+                                        GbSymbole = New Bitmap(System.IO.Path.Combine(path, "gbsymbol.bmp"))
                                         GetMaListe()
                                     ElseIf KeyWord = "Reply" And Aktion = "GbSymbolsTotalLength" And PlanEnabled = True Then
                                         ProgressBar1.Maximum = Val(Daten)

@@ -313,7 +313,7 @@ Partial Public Class WDPRemoteControlPDA
             End If
             ' The bitmap is as large as the tab, not the picture box, so part of it lies under the
             ' scroll bars.
-            picKeyB.Image = New System.Drawing.Bitmap(tabKeyB.Width, tabKeyB.Height, System.Drawing.Imaging.PixelFormat.Format16bppRgb565)
+            picKeyB.Image = New System.Drawing.Bitmap(tabKeyB.Width, tabKeyB.Height, System.Drawing.Imaging.PixelFormat.Format32bppRgb)
             ' The new bitmap holds nothing to reuse, so the next RefreshKeyB must redraw
             ' everything.
             oldXmin = -1
@@ -351,7 +351,7 @@ Partial Public Class WDPRemoteControlPDA
                 picKeyB.Image = Nothing
                 GC.Collect()
             End If
-            picKeyB.Image = New System.Drawing.Bitmap(tabKeyB.Width, tabKeyB.Height, System.Drawing.Imaging.PixelFormat.Format16bppRgb565)
+            picKeyB.Image = New System.Drawing.Bitmap(tabKeyB.Width, tabKeyB.Height, System.Drawing.Imaging.PixelFormat.Format32bppRgb)
         End If
         RefreshKeyB()
 
@@ -610,7 +610,7 @@ Partial Public Class WDPRemoteControlPDA
             picRMK.Image = Nothing
             GC.Collect()
         End If
-        picRMK.Image = New System.Drawing.Bitmap(tabRMK.Width, tabRMK.Height, System.Drawing.Imaging.PixelFormat.Format16bppRgb565)
+        picRMK.Image = New System.Drawing.Bitmap(tabRMK.Width, tabRMK.Height, System.Drawing.Imaging.PixelFormat.Format32bppRgb)
 
         ReDrawRMK()
 

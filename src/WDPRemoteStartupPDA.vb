@@ -43,8 +43,8 @@ Public Class WDPRemoteStartupPDA
     End Sub
     Private Sub WDPRemoteStartupPDA_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim sZeile As String
-        ' CodeBase is the executable's location, so the settings file sits next to the program.
-        path = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase)
+        ' Location is the executable's file, so the settings file sits next to the program.
+        path = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
         LastID = 0
         CurrentTab = 0
         SortMethod = 0
@@ -172,6 +172,7 @@ Public Class WDPRemoteStartupPDA
             Exit Sub
         End Try
         If ServerName = "" Then
+            cmdConnect.Enabled = True
             Exit Sub
         End If
         ' Val of a non-numeric entry is 0, which passes this range check.
@@ -230,9 +231,9 @@ Public Class WDPRemoteStartupPDA
         myFormat.Dispose()
     End Sub
     Private Sub WDPRemoteStartupPDA_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
-        ' The gradient resource is stretched over the whole form area into a 16-bit bitmap of the
+        ' The gradient resource is stretched over the whole form area into a 32-bit bitmap of the
         ' form's size.
-        Dim bm As New Bitmap(Me.Width, Me.Height, Imaging.PixelFormat.Format16bppRgb565)
+        Dim bm As New Bitmap(Me.Width, Me.Height, Imaging.PixelFormat.Format32bppRgb)
         Dim rectSource As New Rectangle(0, 0, Me.Width, Me.Height)
         Dim rectDest As New Rectangle(0, 0, My.Resources.FarbVerlauf5.Width, My.Resources.FarbVerlauf5.Height)
         Using g As Graphics = Graphics.FromImage(bm)
