@@ -1,7 +1,7 @@
 Public Class Eula
     Private Sub mnuFalse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFalse.Click
         ' Ends the whole application, not only this dialog.
-        Application.Exit()
+        End
     End Sub
 
     Private Sub mnuOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOK.Click

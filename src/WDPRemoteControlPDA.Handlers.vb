@@ -109,4 +109,119 @@ Partial Public Class WDPRemoteControlPDA
         Next
     End Sub
 
+    ' Designer positions of the function keys, taken back in portrait.
+    Private KeyPlaces As Dictionary(Of Control, Point)
+
+    ''' <summary>
+    ''' Portrait puts the tab strip along the bottom, landscape along the right side. In landscape
+    ''' the function keys stand four to a row on each side of the tacho, as SimFKlickLand reads
+    ''' them: F1..F4 from the outside in on the left, FDF1..FDF4 from the inside out on the right.
+    ''' </summary>
+    Private Sub WDPRemoteControlPDA_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize, Me.Shown
+        ' Before Load has filled FunktionsSchalter there is nothing to place.
+        If FunktionsSchalter(0) Is Nothing Then Exit Sub
+        LandScape = Me.ClientSize.Width > Me.ClientSize.Height
+        Dim Strip As Integer = Math.Min(panelTab.Width, panelTab.Height)
+        If LandScape Then
+            panelTab.SetBounds(Me.ClientSize.Width - Strip, 0, Strip, Me.ClientSize.Height)
+        Else
+            panelTab.SetBounds(0, Me.ClientSize.Height - Strip, Me.ClientSize.Width, Strip)
+        End If
+        For Each Tab As Panel In New Panel() {tabLok, tabKeyB, tabRMK, tabTask}
+            Tab.SetBounds(0, 0, Me.ClientSize.Width - IIf(LandScape, Strip, 0), Me.ClientSize.Height - IIf(LandScape, 0, Strip))
+        Next
+        If KeyPlaces Is Nothing Then
+            KeyPlaces = New Dictionary(Of Control, Point)
+            For Index As Integer = 0 To 33
+                KeyPlaces(FunktionsSchalter(Index)) = FunktionsSchalter(Index).Location
+            Next
+        End If
+        For Each Key As KeyValuePair(Of Control, Point) In KeyPlaces
+            Key.Key.Location = Key.Value
+        Next
+        ' Gap between two rows of keys.
+        FAbStand = F3.Top - F1.Top - F1.Height
+        If LandScape Then
+            Dim Breite As Integer = picTacho.Left \ 4
+            For Index As Integer = 1 To 16
+                Dim Zeile As Integer = (Index - 1) \ 4
+                Dim Spalte As Integer = (Index - 1) Mod 4
+                FunktionsSchalter(Index).Location = New Point(Spalte * Breite, KeyPlaces(FunktionsSchalter(1 + Zeile * 2)).Y)
+                FunktionsSchalter(Index + 16).Location = New Point(picTacho.Right + Spalte * Breite, KeyPlaces(FunktionsSchalter(1 + Zeile * 2)).Y)
+            Next
+        End If
+    End Sub
+
+    Private Sub TextBox1_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox1.GotFocus
+        Tastatur.Hide()
+    End Sub
+
+    ''' <summary>
+    ''' The address pad closes by itself three seconds after the last digit and selects its match,
+    ''' as Enter does.
+    ''' </summary>
+    Private Sub Timer2_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer2.Tick
+        If Not picDigiNr.Visible Then Exit Sub
+        AuswahlOpen += 1
+        If AuswahlOpen * Timer2.Interval >= 3000 Then
+            WDPRemoteControlPDA_KeyDown(Me, New KeyEventArgs(Keys.Enter))
+        End If
+    End Sub
+
+    Private Sub cmdVibra_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdVibra.Click
+        vibraOn = Not vibraOn
+        cmdVibra.Checked = vibraOn
+    End Sub
+
+    Private Sub mnuStandBy_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuStandBy.Click
+        BlockStandBy = Not BlockStandBy
+        mnuStandBy.Checked = BlockStandBy
+    End Sub
+
+    Private Sub mnuAutomatic_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuAutomatic.Click
+        If AutomatikState = 1 Then
+            Send("[Command AutomatikStart]")
+        ElseIf AutomatikState = 2 Then
+            Send("[Command AutomatikStop]")
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The knob stands where SollG is: 0 at the left end, 1000 at the right.
+    ''' </summary>
+    Private Sub picSlider_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picSlider.Paint
+        Dim Knopf As Integer = picSlider.Height \ 2
+        Using Pinsel As New SolidBrush(Color.White)
+            e.Graphics.FillRectangle(Pinsel, SollG * (picSlider.Width - Knopf) \ 1000, 0, Knopf, picSlider.Height)
+        End Using
+    End Sub
+
+    Private Sub tabTask_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles tabTask.Resize
+        lstTask.SetBounds(0, 0, tabTask.Width, tabTask.Height)
+        ColumnHeader1.Width = tabTask.Width \ 2
+        ColumnHeader2.Width = tabTask.Width - ColumnHeader1.Width
+    End Sub
+
+    Private Sub txtSucheLok_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtSucheLok.KeyPress
+        If txtSucheLok.Visible And e.KeyChar = Chr(13) Then CommandSearchToggle(0)
+    End Sub
+
+    Private Sub txtSucheLok_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtSucheLok.LostFocus
+        If txtSucheLok.Visible Then txtSucheLok.Focus()
+    End Sub
+
+    ''' <summary>
+    ''' Selects the first locomotive whose text starts with the search, or has it right after a
+    ''' space, as the article search matches.
+    ''' </summary>
+    Private Sub txtSucheLok_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtSucheLok.TextChanged
+        If txtSucheLok.Text = "" Or LokListe Is Nothing Then Exit Sub
+        For Index As Integer = 0 To UBound(LokListe)
+            If UCase(LokListe(Index).ToString) Like UCase(txtSucheLok.Text) & "*" Or UCase(LokListe(Index).ToString) Like "* " & UCase(txtSucheLok.Text) & "*" Then
+                cmbLoks.SelectedIndex = Index
+                Exit For
+            End If
+        Next
+    End Sub
+
 End Class

@@ -1,0 +1,161 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Text
+Imports System.Threading
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Drives the program's forms from a test: runs the message loop, answers dialogs from inside
+''' the modal loop that shows them, and plays the server side over loopback.
+''' </summary>
+Public Module Ui
+
+    Public Function PumpUntil(ByVal cond As Func(Of Boolean), Optional ByVal ms As Integer = 5000) As Boolean
+        Dim untilTime As Date = Date.Now.AddMilliseconds(ms)
+        Do
+            Application.DoEvents()
+            If cond() Then Return True
+            Thread.Sleep(10)
+        Loop While Date.Now < untilTime
+        Return cond()
+    End Function
+
+    ''' <summary>
+    ''' Calls act once with the first shown form that fits, from a timer that also ticks inside
+    ''' ShowDialog and MsgBox loops.
+    ''' </summary>
+    Public Sub WhenShown(ByVal fits As Func(Of Form, Boolean), ByVal act As Action(Of Form))
+        Dim tm As New System.Windows.Forms.Timer With {.Interval = 50}
+        AddHandler tm.Tick, Sub()
+                                For Each f As Form In Application.OpenForms
+                                    If f.Visible AndAlso fits(f) Then
+                                        tm.Stop()
+                                        tm.Dispose()
+                                        act(f)
+                                        Exit For
+                                    End If
+                                Next
+                            End Sub
+        tm.Start()
+    End Sub
+
+    Public Sub WhenShown(Of T As Form)(ByVal act As Action(Of T))
+        WhenShown(Function(f) TypeOf f Is T, Sub(f) act(CType(f, T)))
+    End Sub
+
+    ''' <summary>
+    ''' Answers the next message box by its button's text and hands its message to seen.
+    ''' </summary>
+    Public Sub AnswerMessage(ByVal button As String, Optional ByVal seen As Action(Of String) = Nothing)
+        WhenShown(Function(f) f.GetType.Name = "MessageBoxForm",
+                  Sub(f)
+                      If seen IsNot Nothing Then seen(MessageText(f))
+                      For Each c As Control In f.Controls
+                          If TypeOf c Is Button AndAlso c.Text.Replace("&", "") = button Then CType(c, Button).PerformClick() : Exit Sub
+                      Next
+                  End Sub)
+    End Sub
+
+    Private Function MessageText(ByVal f As Form) As String
+        Dim field = f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        If field Is Nothing Then Return ""
+        Return CStr(field.GetValue(f))
+    End Function
+
+    ' Raises a control's mouse event (what: Down, Move or Up) with the left button at x, y.
+    Public Sub Mouse(ByVal c As Control, ByVal what As String, ByVal x As Integer, ByVal y As Integer)
+        Raise(c, "OnMouse" & what, New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
+    End Sub
+
+    Public Sub Tap(ByVal c As Control, ByVal x As Integer, ByVal y As Integer)
+        Mouse(c, "Down", x, y)
+        Mouse(c, "Up", x, y)
+    End Sub
+
+    Public Sub Raise(ByVal c As Control, ByVal method As String, ByVal e As EventArgs)
+        GetType(Control).GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {e})
+    End Sub
+
+    Public ReadOnly Property IniFile As String
+        Get
+            Return IO.Path.Combine(IO.Path.GetDirectoryName(GetType(WDPRemoteStartupPDA).Assembly.Location), "WdpPda.ini")
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Shows the start form as the program's first start does: the licence agreement comes first,
+    ''' and this test accepts it through its menu.
+    ''' </summary>
+    Public Function StartProgram(Optional ByVal fresh As Boolean = True) As WDPRemoteStartupPDA
+        If fresh AndAlso IO.File.Exists(IniFile) Then IO.File.Delete(IniFile)
+        If fresh Then WhenShown(Of Eula)(Sub(e) e.mnuOK.PerformClick())
+        Dim f As New WDPRemoteStartupPDA
+        f.Show()
+        PumpUntil(Function() f.Visible)
+        Return f
+    End Function
+
+End Module
+
+''' <summary>
+''' The server side of one connection on a loopback port: records what the program sends.
+''' </summary>
+Public Class FakeServer
+    Implements IDisposable
+
+    Private ReadOnly Listener As New TcpListener(IPAddress.Loopback, 0)
+    Private Client As TcpClient
+    Private ReadOnly Buffer As New StringBuilder
+    Public ReadOnly Port As Integer
+
+    Public Sub New()
+        Listener.Start()
+        Port = CType(Listener.LocalEndpoint, IPEndPoint).Port
+        Dim t As New Thread(AddressOf Serve) With {.IsBackground = True}
+        t.Start()
+    End Sub
+
+    Private Sub Serve()
+        Try
+            Client = Listener.AcceptTcpClient()
+            Dim s As NetworkStream = Client.GetStream()
+            Dim b(65535) As Byte
+            Do
+                Dim n As Integer = s.Read(b, 0, b.Length)
+                If n <= 0 Then Exit Do
+                SyncLock Buffer
+                    Buffer.Append(Encoding.UTF8.GetString(b, 0, n))
+                End SyncLock
+            Loop
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    Public Function Received() As String
+        SyncLock Buffer
+            Return Buffer.ToString
+        End SyncLock
+    End Function
+
+    Public Function Got(ByVal text As String, Optional ByVal ms As Integer = 5000) As Boolean
+        Return PumpUntil(Function() Received.Contains(text), ms)
+    End Function
+
+    Public Sub Clear()
+        SyncLock Buffer
+            Buffer.Clear()
+        End SyncLock
+    End Sub
+
+    Public Sub Send(ByVal text As String)
+        PumpUntil(Function() Client IsNot Nothing)
+        Dim b As Byte() = Encoding.UTF8.GetBytes(text)
+        Client.GetStream().Write(b, 0, b.Length)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Client IsNot Nothing Then Client.Close()
+        Listener.Stop()
+    End Sub
+End Class
