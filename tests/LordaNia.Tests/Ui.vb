@@ -77,6 +77,15 @@ Public Module Ui
         GetType(Control).GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {e})
     End Sub
 
+    ' Reads a private field of a form.
+    Public Function Field(ByVal o As Object, ByVal name As String) As Object
+        Return o.GetType.GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(o)
+    End Function
+
+    Public Sub Key(ByVal c As Control, ByVal k As Keys)
+        Raise(c, "OnKeyDown", New KeyEventArgs(k))
+    End Sub
+
     Public ReadOnly Property IniFile As String
         Get
             Return IO.Path.Combine(IO.Path.GetDirectoryName(GetType(WDPRemoteStartupPDA).Assembly.Location), "WdpPda.ini")
@@ -96,7 +105,91 @@ Public Module Ui
         Return f
     End Function
 
+    ''' <summary>
+    ''' Starts the program against the stand-in server, connects as a user does and runs body
+    ''' while the control screen is open; the control screen is closed afterwards.
+    ''' </summary>
+    Public Sub WithControlScreen(ByVal planMode As Boolean, ByVal body As Action(Of WDPRemoteControlPDA, StandIn), Optional ByVal fresh As Boolean = True)
+        Using server As New StandIn
+            Dim f As WDPRemoteStartupPDA = StartProgram(fresh)
+            PlanEnabled = planMode
+            f.txtIPWDP.Text = "127.0.0.1"
+            f.txtWDPPort.Text = server.Port.ToString
+            Dim failure As Exception = Nothing
+            WhenShown(Of WDPRemoteControlPDA)(Sub(c)
+                                                  Try
+                                                      server.Got(">> [Reply LokList ")
+                                                      PumpUntil(Function() c.cmbLoks.SelectedItem IsNot Nothing AndAlso Not c.prgWindow.Visible)
+                                                      body(c, server)
+                                                  Catch ex As Exception
+                                                      failure = ex
+                                                  End Try
+                                                  If Not c.IsDisposed Then c.Close()
+                                              End Sub)
+            f.cmdConnect.PerformClick()
+            If failure IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(failure).Throw()
+        End Using
+    End Sub
+
 End Module
+
+''' <summary>
+''' The stand-in server of stubs/Server in a process of its own on a free loopback port. Its log
+''' tells what it received ("<< ") and sent (">> "); lines written to it stand for events at the
+''' server's side.
+''' </summary>
+Public Class StandIn
+    Implements IDisposable
+
+    Private ReadOnly Server As Process
+    Private ReadOnly Log As New StringBuilder
+    Public ReadOnly Port As Integer
+
+    Public Sub New()
+        Dim probe As New TcpListener(IPAddress.Loopback, 0)
+        probe.Start()
+        Port = CType(probe.LocalEndpoint, IPEndPoint).Port
+        probe.Stop()
+        Dim exe As String = IO.Path.GetFullPath(IO.Path.Combine(IO.Path.GetDirectoryName(IniFile), "../../../../../stubs/Server/bin/Debug/net48/LordaNiaServer.exe"))
+        Server = Process.Start(New ProcessStartInfo("mono", """" & exe & """ " & Port) With {
+            .UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True})
+        AddHandler Server.OutputDataReceived, Sub(s, e)
+                                                  SyncLock Log
+                                                      Log.AppendLine(e.Data)
+                                                  End SyncLock
+                                              End Sub
+        Server.BeginOutputReadLine()
+        Got("-- ")
+    End Sub
+
+    Public Function Received() As String
+        SyncLock Log
+            Return Log.ToString
+        End SyncLock
+    End Function
+
+    ''' <summary>
+    ''' Waits for text in the server's log, running the program's message loop meanwhile.
+    ''' </summary>
+    Public Function Got(ByVal text As String, Optional ByVal ms As Integer = 8000) As Boolean
+        Return PumpUntil(Function() Received.Contains(text), ms)
+    End Function
+
+    Public Sub Clear()
+        SyncLock Log
+            Log.Clear()
+        End SyncLock
+    End Sub
+
+    Public Sub Type(ByVal line As String)
+        Server.StandardInput.WriteLine(line)
+        Server.StandardInput.Flush()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not Server.HasExited Then Server.Kill()
+    End Sub
+End Class
 
 ''' <summary>
 ''' The server side of one connection on a loopback port: records what the program sends.
