@@ -482,7 +482,7 @@ Partial Public Class WDPRemoteControlPDA
         networkStream = Nothing
         myTcpClient = Nothing
         MainForm.Save()
-        Application.Exit()
+        End
     End Sub
 
     Private Sub WDPRemoteControlPDA_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown

@@ -607,7 +607,7 @@ Partial Class WDPRemoteControlPDA
         '
         'panelTab
         '
-        Me.panelTab.Controls.Add(Me.prgWindow)
+        Me.Controls.Add(Me.prgWindow)
         resources.ApplyResources(Me.panelTab, "panelTab")
         Me.panelTab.Name = "panelTab"
         '

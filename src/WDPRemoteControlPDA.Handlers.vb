@@ -109,8 +109,8 @@ Partial Public Class WDPRemoteControlPDA
         Next
     End Sub
 
-    ' Designer positions of the function keys, taken back in portrait.
-    Private KeyPlaces As Dictionary(Of Control, Point)
+    ' Designer places of the function keys, taken back in portrait.
+    Private KeyPlaces As Dictionary(Of Control, Rectangle)
 
     ''' <summary>
     ''' Portrait puts the tab strip along the bottom, landscape along the right side. In landscape
@@ -131,13 +131,13 @@ Partial Public Class WDPRemoteControlPDA
             Tab.SetBounds(0, 0, Me.ClientSize.Width - IIf(LandScape, Strip, 0), Me.ClientSize.Height - IIf(LandScape, 0, Strip))
         Next
         If KeyPlaces Is Nothing Then
-            KeyPlaces = New Dictionary(Of Control, Point)
+            KeyPlaces = New Dictionary(Of Control, Rectangle)
             For Index As Integer = 0 To 33
-                KeyPlaces(FunktionsSchalter(Index)) = FunktionsSchalter(Index).Location
+                KeyPlaces(FunktionsSchalter(Index)) = FunktionsSchalter(Index).Bounds
             Next
         End If
-        For Each Key As KeyValuePair(Of Control, Point) In KeyPlaces
-            Key.Key.Location = Key.Value
+        For Each Key As KeyValuePair(Of Control, Rectangle) In KeyPlaces
+            Key.Key.Bounds = Key.Value
         Next
         ' Gap between two rows of keys.
         FAbStand = F3.Top - F1.Top - F1.Height
@@ -146,8 +146,8 @@ Partial Public Class WDPRemoteControlPDA
             For Index As Integer = 1 To 16
                 Dim Zeile As Integer = (Index - 1) \ 4
                 Dim Spalte As Integer = (Index - 1) Mod 4
-                FunktionsSchalter(Index).Location = New Point(Spalte * Breite, KeyPlaces(FunktionsSchalter(1 + Zeile * 2)).Y)
-                FunktionsSchalter(Index + 16).Location = New Point(picTacho.Right + Spalte * Breite, KeyPlaces(FunktionsSchalter(1 + Zeile * 2)).Y)
+                FunktionsSchalter(Index).SetBounds(Spalte * Breite, KeyPlaces(FunktionsSchalter(1 + Zeile * 2)).Y, Breite - 1, F1.Height)
+                FunktionsSchalter(Index + 16).SetBounds(picTacho.Right + Spalte * Breite, KeyPlaces(FunktionsSchalter(1 + Zeile * 2)).Y, Breite - 1, F1.Height)
             Next
         End If
     End Sub

@@ -221,7 +221,7 @@ Public Class WDPRemoteStartupPDA
         e.Graphics.DrawString(Label2.Text, Label2.Font, myBrush, New RectangleF(Label2.Left, Label2.Top, Label2.Width, Label2.Height), myFormat)
         e.Graphics.DrawString(Label3.Text, Label3.Font, myBrush, New RectangleF(Label3.Left, Label3.Top, Label3.Width, Label3.Height), myFormat)
         ' The label texts are drawn in white onto the background picture at the labels' positions.
-        e.Graphics.DrawString(Me.lblIPs.Text, Me.lblIPs.Font, myBrush, New RectangleF(Me.Width / 2 - Me.lblIPs.Width / 2, Me.Height - lblIPs.Height * LineCount - 2, Me.lblIPs.Width, Me.lblIPs.Height * LineCount), myFormat)
+        e.Graphics.DrawString(Me.lblIPs.Text, Me.lblIPs.Font, myBrush, New RectangleF(Me.ClientSize.Width / 2 - Me.lblIPs.Width / 2, Me.ClientSize.Height - lblIPs.Height * LineCount - 2, Me.lblIPs.Width, Me.lblIPs.Height * LineCount), myFormat)
         e.Graphics.DrawString(ToolStripStatusLabel1.Text, ToolStripStatusLabel1.Font, myBrush, New RectangleF(ToolStripStatusLabel1.Left, ToolStripStatusLabel1.Top, ToolStripStatusLabel1.Width, ToolStripStatusLabel1.Height), myFormat)
         ia = New ImageAttributes
         ' Magenta pixels of the exit icon are drawn transparent.
