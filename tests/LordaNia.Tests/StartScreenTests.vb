@@ -26,11 +26,9 @@ Public Class StartScreenTests
         ' The program runs in a process of its own, as a user starts it, and Reject is clicked in
         ' the licence window's menu.
         If IO.File.Exists(IniFile) Then IO.File.Delete(IniFile)
-        Dim p As Process = Process.Start(New ProcessStartInfo("mono", "LordaNia.exe") With {
-            .WorkingDirectory = IO.Path.GetDirectoryName(IniFile), .UseShellExecute = False})
+        Dim p As Process = StartProcess()
         Try
-            Dim window As String = Xdo("search --sync --name ""License agreement""").Trim
-            Xdo("mousemove --window " & window & " 70 10 mousedown 1 sleep 0.3 mouseup 1")
+            Click("License agreement", 70, 10)
             Assert.True(p.WaitForExit(15000))
             Assert.Equal(0, p.ExitCode)
             Assert.False(IO.File.Exists(IniFile))
@@ -38,13 +36,6 @@ Public Class StartScreenTests
             If Not p.HasExited Then p.Kill()
         End Try
     End Sub
-
-    Private Function Xdo(ByVal args As String) As String
-        Dim x As Process = Process.Start(New ProcessStartInfo("timeout", "20 xdotool " & args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Dim output As String = x.StandardOutput.ReadToEnd
-        x.WaitForExit(15000)
-        Return output
-    End Function
 
     <Fact>
     Public Sub SettingsAreReadBackAtTheNextStart()

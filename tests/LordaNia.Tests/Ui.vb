@@ -86,6 +86,28 @@ Public Module Ui
         Raise(c, "OnKeyDown", New KeyEventArgs(k))
     End Sub
 
+    ''' <summary>
+    ''' Starts the program in a process of its own, as a user does, for the jobs that end it with
+    ''' End; xdotool then clicks in its windows.
+    ''' </summary>
+    Public Function StartProcess() As Process
+        Return Process.Start(New ProcessStartInfo("mono", "LordaNia.exe") With {
+            .WorkingDirectory = IO.Path.GetDirectoryName(IniFile), .UseShellExecute = False})
+    End Function
+
+    Public Function Xdo(ByVal args As String) As String
+        Dim x As Process = Process.Start(New ProcessStartInfo("timeout", "20 xdotool " & args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim output As String = x.StandardOutput.ReadToEnd
+        x.WaitForExit(15000)
+        Return output
+    End Function
+
+    ' Clicks at x, y in the newest window whose title fits name.
+    Public Sub Click(ByVal name As String, ByVal x As Integer, ByVal y As Integer)
+        Dim windows As String() = Xdo("search --sync --name """ & name & """").Trim.Split(CChar(vbLf))
+        Xdo("mousemove --window " & windows(windows.Length - 1) & " " & x & " " & y & " mousedown 1 sleep 0.3 mouseup 1")
+    End Sub
+
     Public ReadOnly Property IniFile As String
         Get
             Return IO.Path.Combine(IO.Path.GetDirectoryName(GetType(WDPRemoteStartupPDA).Assembly.Location), "WdpPda.ini")
