@@ -122,7 +122,7 @@ Public Class StartScreenTests
     End Sub
 
     Private Sub OpensTheControlScreen(ByVal planMode As Boolean)
-        Using server As New FakeServer
+        Using server As New StandIn
             Dim f As WDPRemoteStartupPDA = StartProgram()
             PlanEnabled = planMode
             f.txtIPWDP.Text = "127.0.0.1"
@@ -133,7 +133,7 @@ Public Class StartScreenTests
                                                                         x.Close()
                                                                     End Sub)
             WhenShown(Of WDPRemoteControlPDA)(Sub(c)
-                                                  asked = server.Got("[Command LokList]")
+                                                  asked = server.Got("<< [Command LokList]")
                                                   c.Close()
                                               End Sub)
             f.cmdConnect.PerformClick()

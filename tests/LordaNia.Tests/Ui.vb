@@ -7,7 +7,7 @@ Imports System.Threading
 
 ''' <summary>
 ''' Drives the program's forms from a test: runs the message loop, answers dialogs from inside
-''' the modal loop that shows them, and plays the server side over loopback.
+''' the modal loop that shows them, and starts the stand-in server.
 ''' </summary>
 Public Module Ui
 
@@ -213,64 +213,3 @@ Public Class StandIn
     End Sub
 End Class
 
-''' <summary>
-''' The server side of one connection on a loopback port: records what the program sends.
-''' </summary>
-Public Class FakeServer
-    Implements IDisposable
-
-    Private ReadOnly Listener As New TcpListener(IPAddress.Loopback, 0)
-    Private Client As TcpClient
-    Private ReadOnly Buffer As New StringBuilder
-    Public ReadOnly Port As Integer
-
-    Public Sub New()
-        Listener.Start()
-        Port = CType(Listener.LocalEndpoint, IPEndPoint).Port
-        Dim t As New Thread(AddressOf Serve) With {.IsBackground = True}
-        t.Start()
-    End Sub
-
-    Private Sub Serve()
-        Try
-            Client = Listener.AcceptTcpClient()
-            Dim s As NetworkStream = Client.GetStream()
-            Dim b(65535) As Byte
-            Do
-                Dim n As Integer = s.Read(b, 0, b.Length)
-                If n <= 0 Then Exit Do
-                SyncLock Buffer
-                    Buffer.Append(Encoding.UTF8.GetString(b, 0, n))
-                End SyncLock
-            Loop
-        Catch ex As Exception
-        End Try
-    End Sub
-
-    Public Function Received() As String
-        SyncLock Buffer
-            Return Buffer.ToString
-        End SyncLock
-    End Function
-
-    Public Function Got(ByVal text As String, Optional ByVal ms As Integer = 5000) As Boolean
-        Return PumpUntil(Function() Received.Contains(text), ms)
-    End Function
-
-    Public Sub Clear()
-        SyncLock Buffer
-            Buffer.Clear()
-        End SyncLock
-    End Sub
-
-    Public Sub Send(ByVal text As String)
-        PumpUntil(Function() Client IsNot Nothing)
-        Dim b As Byte() = Encoding.UTF8.GetBytes(text)
-        Client.GetStream().Write(b, 0, b.Length)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        If Client IsNot Nothing Then Client.Close()
-        Listener.Stop()
-    End Sub
-End Class
