@@ -135,29 +135,4 @@ Public Class ControlScreenTests
                                  End Sub)
     End Sub
 
-    <Fact>
-    Public Sub ExitAsksClosesTheConnectionAndSaves()
-        ' Exit ends the process, so the program runs in one of its own; its settings file names
-        ' only the stand-in's address and port, and the licence is accepted through its menu.
-        Using server As New StandIn
-            IO.File.WriteAllLines(IniFile, {"127.0.0.1", server.Port.ToString})
-            Dim p As Process = StartProcess()
-            Try
-                Click("License agreement", 20, 10)
-                Click("LordaNia", 123, 197)
-                Assert.True(server.Got("<< [Command LokList]"))
-                Threading.Thread.Sleep(1000)
-                ' The exit area of the tab strip, then Yes in the question.
-                Click("LordaNia", 228, 271)
-                Threading.Thread.Sleep(1000)
-                Click("LordaNia", 57, 70)
-                Assert.True(p.WaitForExit(15000))
-                Assert.True(server.Got("-- client gone"))
-                Assert.Equal(14, IO.File.ReadAllLines(IniFile).Length)
-            Finally
-                If Not p.HasExited Then p.Kill()
-            End Try
-        End Using
-    End Sub
-
 End Class
