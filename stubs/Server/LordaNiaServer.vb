@@ -287,7 +287,7 @@ Module LordaNiaServer
 
     Sub SendZugDirSel(x As Integer, y As Integer, l As Lok, vorhanden As Boolean)
         ' Name: ZugDirSel#SelectY#Dir1#Dir2#X#Y#LokID#present; left half of the picture = Dir1.
-        SendStream("ZugDirSel#0#1#2#" & x & "#" & y & "#" & l.ID & "#" & If(vorhanden, 1, 0), Png(LokBild(l)))
+        SendStream("ZugDirSel#0#1#2#" & x & "#" & y & "#" & l.ID & "#" & If(vorhanden, 1, 0), Bytes(LokBild(l), ImageFormat.Png))
     End Sub
 #End Region
 
@@ -307,7 +307,7 @@ Module LordaNiaServer
             If l Is Nothing And act <> "LokList" And act <> "LokDescrList" Then Log("-- no locomotive " & d(0)) : Return
         End If
         Select Case act
-            Case "FuncIcons" : SendStream("FuncIcons", Png(FuncSheet()))
+            Case "FuncIcons" : SendStream("FuncIcons", Bytes(FuncSheet(), ImageFormat.Png))
             Case "SysStatus" : Send(If(SysGo, "[Reply Go]", "[Reply Stop]"))
             Case "AutomatikState" : Send("[Reply AutomatikState " & Auto & "]")
             Case "AutomatikStart" : Auto = 2 : Send("[Event AutomatikState 2]")
@@ -349,7 +349,7 @@ Module LordaNiaServer
                 RmkStart = Val(d(0)) : RmkAnz = Val(d(1))
                 For m = Math.Max(1, RmkStart) To Math.Min(248, RmkStart + RmkAnz - 1) : RmkSenden(m) : Next
             Case "GbSymbolsBMP"
-                SymBytes = Bmp(TrackSheet(If(Val(daten) >= 4, CInt(Val(daten)), 16))) : SymPos = 0
+                SymBytes = Bytes(TrackSheet(If(Val(daten) >= 4, CInt(Val(daten)), 16)), ImageFormat.Bmp) : SymPos = 0
                 Send("[Reply GbSymbolsTotalLength " & SymBytes.Length & "]")
                 SymbolTeil("GbSymbolsStart")
             Case "GbSymbolsNext"
@@ -361,7 +361,8 @@ Module LordaNiaServer
                 Dim cells As New List(Of String)
                 For y = 0 To PlanHoehe - 1
                     For x = 0 To PlanBreite - 1
-                        If Zelle(x, y) <> "" Then cells.Add(Zelle(x, y))
+                        Dim z = Zelle(x, y)
+                        If z <> "" Then cells.Add(z)
                     Next
                 Next
                 For i = 0 To cells.Count - 1 Step 16 : PlanTeile.Add(String.Join("|", cells.Skip(i).Take(16))) : Next
@@ -529,16 +530,9 @@ Module LordaNiaServer
 #End Region
 
 #Region "Pictures (blank placeholders)"
-    Function Png(b As Bitmap) As Byte()
+    Function Bytes(b As Bitmap, format As ImageFormat) As Byte()
         Using ms As New MemoryStream
-            b.Save(ms, ImageFormat.Png) : b.Dispose()
-            Return ms.ToArray()
-        End Using
-    End Function
-
-    Function Bmp(b As Bitmap) As Byte()
-        Using ms As New MemoryStream
-            b.Save(ms, ImageFormat.Bmp) : b.Dispose()
+            b.Save(ms, format) : b.Dispose()
             Return ms.ToArray()
         End Using
     End Function

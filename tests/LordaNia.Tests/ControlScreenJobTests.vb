@@ -58,9 +58,7 @@ Public Class ControlScreenJobTests
             Assert.True(server.Got("<< [Command MaDown 8;3]"))
             ' Dragging two rows down, left of the keys, brings the list two rows back.
             Dim y As Integer = CInt(RowHeight(c))
-            Mouse(c.picKeyB, "Down", 50, y)
-            Mouse(c.picKeyB, "Move", 50, CInt(y + 2.1 * RowHeight(c)))
-            Mouse(c.picKeyB, "Up", 50, CInt(y + 2.1 * RowHeight(c)))
+            Drag(c.picKeyB, 50, y, 50, CInt(y + 2.1 * RowHeight(c)))
             Assert.Equal(2, c.VScrollBar1.Value)
             PressKey(c, 0)
             Assert.True(server.Got("<< [Command MaDown 14;6]"))
@@ -133,9 +131,7 @@ Public Class ControlScreenJobTests
             c.HScrollBar1.Value = 5
             Assert.Equal(5, offSetX)
             Assert.Equal(w1, Cell(c, 9, 3))
-            Mouse(c.picKeyB, "Down", 200, 100)
-            Mouse(c.picKeyB, "Move", 200 - 3 * 16, 100)
-            Mouse(c.picKeyB, "Up", 200 - 3 * 16, 100)
+            Drag(c.picKeyB, 200, 100, 200 - 3 * 16, 100)
             Assert.Equal(8, c.HScrollBar1.Value)
             Assert.Equal(w1, Cell(c, 9, 3))
             Assert.DoesNotContain("MaDown", server.Received)
@@ -309,9 +305,7 @@ Public Class ControlScreenJobTests
             Assert.True(server.Got("<< [Command RMKSelect 9;8]"))
             Assert.True(PumpUntil(Function() Not Red(c, 0, 0)))
             Dim y As Integer = c.picRMK.Height \ 2
-            Mouse(c.picRMK, "Down", 100, y)
-            Mouse(c.picRMK, "Move", 100, y + 2 * (c.picRMK.Height \ 8) + 1)
-            Mouse(c.picRMK, "Up", 100, y + 2 * (c.picRMK.Height \ 8) + 1)
+            Drag(c.picRMK, 100, y, 100, y + 2 * (c.picRMK.Height \ 8) + 1)
             Assert.True(server.Got("<< [Command RMKSelect 7;8]"))
             c.cmdSuche.PerformClick()
             Assert.True(c.txtSucheRMK.Visible)
@@ -442,8 +436,7 @@ Public Class ControlScreenJobTests
 
     Private Shared Sub PressKey(ByVal c As WDPRemoteControlPDA, ByVal row As Integer)
         Dim x As Integer = c.picKeyB.Width - c.VScrollBar1.Width - 20, y As Integer = CInt((row + 0.5) * RowHeight(c))
-        Mouse(c.picKeyB, "Down", x, y)
-        Mouse(c.picKeyB, "Up", x, y)
+        Tap(c.picKeyB, x, y)
     End Sub
 
     ' The names of the key list shown; entry 0 stays empty.

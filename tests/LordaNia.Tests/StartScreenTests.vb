@@ -122,24 +122,14 @@ Public Class StartScreenTests
     End Sub
 
     Private Sub OpensTheControlScreen(ByVal planMode As Boolean)
-        Using server As New StandIn
-            Dim f As WDPRemoteStartupPDA = StartProgram()
-            PlanEnabled = planMode
-            f.txtIPWDP.Text = "127.0.0.1"
-            f.txtWDPPort.Text = server.Port.ToString
-            Dim asked As Boolean = False, errors As String = ""
-            WhenShown(Function(x) x.GetType.Name = "MessageBoxForm", Sub(x)
-                                                                        errors = "message box"
-                                                                        x.Close()
-                                                                    End Sub)
-            WhenShown(Of WDPRemoteControlPDA)(Sub(c)
-                                                  asked = server.Got("<< [Command LokList]")
-                                                  c.Close()
-                                              End Sub)
-            f.cmdConnect.PerformClick()
-            Assert.True(asked)
-            Assert.Equal("", errors)
-        End Using
+        Dim asked As Boolean = False, errors As String = ""
+        WhenShown(Function(x) x.GetType.Name = "MessageBoxForm", Sub(x)
+                                                                    errors = "message box"
+                                                                    x.Close()
+                                                                End Sub)
+        WithControlScreen(planMode, Sub(c, server) asked = server.Got("<< [Command LokList]"))
+        Assert.True(asked)
+        Assert.Equal("", errors)
     End Sub
 
     <Fact>

@@ -73,6 +73,13 @@ Public Module Ui
         Mouse(c, "Up", x, y)
     End Sub
 
+    ' Presses at x1, y1, moves to x2, y2 and releases there.
+    Public Sub Drag(ByVal c As Control, ByVal x1 As Integer, ByVal y1 As Integer, ByVal x2 As Integer, ByVal y2 As Integer)
+        Mouse(c, "Down", x1, y1)
+        Mouse(c, "Move", x2, y2)
+        Mouse(c, "Up", x2, y2)
+    End Sub
+
     Public Sub Raise(ByVal c As Control, ByVal method As String, ByVal e As EventArgs)
         GetType(Control).GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {e})
     End Sub
