@@ -8,6 +8,9 @@ Partial Public Class WDPRemoteControlPDA
     ''' maximum of 26. Offsets past the maximum are clamped to it.
     ''' </summary>
     Private Sub setScrollBarPlan()
+        ' Setting the range or Value can raise the scroll events, so the flag is held True while
+        ' they are set.
+        setScrollBarByCode = True
 
         VScrollBar1.Minimum = 0
         VScrollBar1.Maximum = max(0, PlanZeilen + 1 - picKeyB.Height / ZoomFaktor)
@@ -18,10 +21,6 @@ Partial Public Class WDPRemoteControlPDA
         HScrollBar1.Maximum = max(0, PlanSpalten + 1 - picKeyB.Width / ZoomFaktor)
         HScrollBar1.SmallChange = 1
         HScrollBar1.LargeChange = 1
-
-        ' Setting Value can raise the scroll events, so the flag is held True only while these
-        ' assignments run.
-        setScrollBarByCode = True
 
         If offSetX < HScrollBar1.Maximum Then
             HScrollBar1.Value = offSetX
@@ -491,7 +490,7 @@ Partial Public Class WDPRemoteControlPDA
         ' 0-9 DigitKeyboard
         ' Enter, Left, Right Fourway
 
-        Static BaureihenIndex As Integer
+        Static BaureihenIndex As Integer = -1
 
         ' Tasten wenn lokSuche aktiv ist
         If txtSucheLok.Visible Then Exit Sub
@@ -534,7 +533,7 @@ Partial Public Class WDPRemoteControlPDA
             TastaturAuswahl = ""
             AuswahlOpen = 0
             lblDigiNr.Text = ""
-            BaureihenIndex = 0
+            BaureihenIndex = -1
             TextBox1.Text = ""
             TextBox1.Focus()
         ElseIf picDigiNr.Visible And DigitKey = 10 Then
@@ -576,14 +575,14 @@ Partial Public Class WDPRemoteControlPDA
             End If
         End If
         If DigitKey = 10 Then   ' Close dial
-            ' 0 means no match, which works because SuchBaureihe never returns 0.
-            If BaureihenIndex > 0 Then
+            ' -1 means no match.
+            If BaureihenIndex > -1 Then
                 Try
                     cmbLoks.SelectedItem = LokListe(BaureihenIndex)
                 Catch ex As Exception
                 End Try
             End If
-            BaureihenIndex = 0
+            BaureihenIndex = -1
         End If
     End Sub
 
@@ -592,7 +591,7 @@ Partial Public Class WDPRemoteControlPDA
     ''' 120..129 and 1200..1299, and the label then shows "12-".
     ''' </summary>
     Private Function ExistLoksInNextDecade(ByVal Adresse As Integer) As Boolean
-        For Index As Integer = 1 To UBound(LokListe)
+        For Index As Integer = 0 To UBound(LokListe)
             If Adresse < 1000 Then
                 If LokListe(Index).DNr >= Adresse * 10 And LokListe(Index).DNr <= Adresse * 10 + 9 Then
                     Return True
@@ -609,7 +608,7 @@ Partial Public Class WDPRemoteControlPDA
 
     Private Function SuchBaureihe(ByVal Adresse As Integer) As Integer
 
-        For Index As Integer = 1 To UBound(LokListe)
+        For Index As Integer = 0 To UBound(LokListe)
             If LokListe(Index).DNr = Adresse Then
                 Return Index
             End If

@@ -41,7 +41,10 @@ Partial Public Class WDPRemoteControlPDA
                         ' from 3 to 5 moves the picture by (3 - 5) * 24 = -48 pixels. The right
                         ' strip is then filled from x = (10 - 2) * 24 = 192, (2 + 2) * 24 = 96
                         ' pixels wide.
-                        grafik.DrawImage(picKeyB.Image, CSng((oldXmin - minX) * ZoomFaktor), CSng((oldYmin - minY) * ZoomFaktor))
+                        ' The old picture is copied from a snapshot, as a copy onto itself smears.
+                        Using altesBild As Image = CType(picKeyB.Image.Clone, Image)
+                            grafik.DrawImage(altesBild, CSng((oldXmin - minX) * ZoomFaktor), CSng((oldYmin - minY) * ZoomFaktor))
+                        End Using
 
                         If minX < oldXmin Then grafik.FillRectangle(farb, 0, 0, CSng((oldXmin - minX) * ZoomFaktor), tabKeyB.Height)
 
@@ -501,10 +504,11 @@ Partial Public Class WDPRemoteControlPDA
             oldXmax = -1
             oldYmin = -1
             oldYmax = -1
-            ' This runs before RefreshKeyB, which reads ZoomFaktor to size the visible window.
+            ' This runs before RefreshKeyB, which reads ZoomFaktor to size the visible window. The
+            ' fonts are set before the scroll bars move, as those redraw the plan.
             SetZoomFaktor()
-            setScrollBarPlan()
             SetFonts()
+            setScrollBarPlan()
             RefreshKeyB()
         Else
             CommandSearchToggle(CurrentTab)

@@ -120,6 +120,7 @@ Partial Public Class WDPRemoteControlPDA
     Private Sub WDPRemoteControlPDA_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize, Me.Shown
         ' Before Load has filled FunktionsSchalter there is nothing to place.
         If FunktionsSchalter(0) Is Nothing Then Exit Sub
+        Dim Gedreht As Boolean = LandScape <> (Me.ClientSize.Width > Me.ClientSize.Height)
         LandScape = Me.ClientSize.Width > Me.ClientSize.Height
         Dim Strip As Integer = Math.Min(panelTab.Width, panelTab.Height)
         If LandScape Then
@@ -150,6 +151,12 @@ Partial Public Class WDPRemoteControlPDA
                 FunktionsSchalter(Index + 16).SetBounds(picTacho.Right + Spalte * Breite, KeyPlaces(FunktionsSchalter(1 + Zeile * 2)).Y, Breite - 1, F1.Height)
             Next
         End If
+        ' In landscape a control that does not fit the tab's height is hidden.
+        For Each Teil As Control In New Control() {picSlider, picHalt}
+            Teil.Visible = Not LandScape Or Teil.Bottom <= tabLok.Height
+        Next
+        ' The feedback tab shows another number of modules now, so it asks for its window again.
+        If Gedreht And CurrentTab = 2 Then SetVisibleTab(2)
     End Sub
 
     Private Sub TextBox1_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox1.GotFocus

@@ -139,6 +139,46 @@ Public Class ControlScreenJobTests
     End Sub
 
     <Fact>
+    Public Sub ScrollingBackLeftAndUpDrawsAsAFullRedraw()
+        WithPlan(Sub(c, server)
+            ' At 150 % the plan scrolls both ways; it is drawn anew there, so only scrolling counts.
+            c.cmdSuche.PerformClick()
+            Redrawn(c, True)
+            c.HScrollBar1.Value = 6
+            c.VScrollBar1.Value = 3
+            c.HScrollBar1.Value = 2
+            c.VScrollBar1.Value = 1
+            Assert.Equal(Redrawn(c, False), Redrawn(c, True))
+        End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub EveryZoomStepDrawsWithItsOwnFonts()
+        WithPlan(Sub(c, server)
+            ' Scrolled at 200 %, so that the step to 50 % moves the scroll bars.
+            c.cmdSuche.PerformClick()
+            c.cmdSuche.PerformClick()
+            c.HScrollBar1.Value = 10
+            c.cmdSuche.PerformClick()
+            ' The train-number fields, whose names are drawn in the zoom's font.
+            Dim fields As Func(Of Integer()) = Function() {4, 5, 6, 20, 21, 22}.SelectMany(Function(x) Cell(c, x, 3)).Concat({18, 19, 20}.SelectMany(Function(x) Cell(c, x, 6))).ToArray
+            Dim drawn As Integer() = fields()
+            Redrawn(c, True)
+            Assert.Equal(drawn, fields())
+        End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PlanOpensWhereItWasLeft()
+        Dim settings As String() = {"127.0.0.1", "5555", "0", "0", "1", "0", "0", "0", "1", "5", "0", "100", "1", "device-1"}
+        IO.File.WriteAllLines(IniFile, settings)
+        WithControlScreen(True, Sub(c, server)
+            Assert.Equal({5, 0}, {c.HScrollBar1.Value, c.VScrollBar1.Value})
+            Assert.Equal({5, 0}, {offSetX, offSetY})
+        End Sub, False)
+    End Sub
+
+    <Fact>
     Public Sub TappingASwitchSwitchesItAndItsCellIsRedrawn()
         WithPlan(Sub(c, server)
             Dim before As Integer() = Cell(c, 9, 3)
@@ -455,6 +495,21 @@ Public Class ControlScreenJobTests
         Dim b As Bitmap = CType(c.picKeyB.Image, Bitmap), z As Integer = CInt(ZoomFaktor), p As New List(Of Integer)
         For i As Integer = 0 To z * z - 1
             p.Add(b.GetPixel((x - c.HScrollBar1.Value) * z + i Mod z, (y - c.VScrollBar1.Value) * z + i \ z).ToArgb)
+        Next
+        Return p.ToArray
+    End Function
+
+    ' The plan's visible picture as drawn, or after a full redraw at the same offsets.
+    Private Shared Function Redrawn(ByVal c As WDPRemoteControlPDA, ByVal full As Boolean) As Integer()
+        If full Then
+            For Each name As String In {"oldXmin", "oldXmax", "oldYmin", "oldYmax"}
+                c.GetType.GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(c, -1)
+            Next
+            c.GetType.GetMethod("RefreshKeyB", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, Nothing)
+        End If
+        Dim b As Bitmap = CType(c.picKeyB.Image, Bitmap), p As New List(Of Integer)
+        For i As Integer = 0 To c.picKeyB.Width * c.picKeyB.Height - 1
+            p.Add(b.GetPixel(i Mod c.picKeyB.Width, i \ c.picKeyB.Width).ToArgb)
         Next
         Return p.ToArray
     End Function

@@ -40,6 +40,39 @@ Public Class HandlerTests
     End Sub
 
     <Fact>
+    Public Sub AddressPadFindsTheFirstLocomotiveAndNoneForAnUnknownAddress()
+        WithControlScreen(False, Sub(c, server)
+                                     c.cmbLoks.SelectedIndex = 1
+                                     For Each k As Keys In {Keys.D9, Keys.D9, Keys.D9, Keys.Enter}
+                                         Key(c, k)
+                                     Next
+                                     Assert.Equal(2L, CType(c.cmbLoks.SelectedItem, ListElement).ID)
+                                     Key(c, Keys.D1)
+                                     Key(c, Keys.D8)
+                                     Assert.Equal("BR 218", c.lblSuchBaureihe.Text)
+                                     Key(c, Keys.Enter)
+                                     Assert.Equal(1L, CType(c.cmbLoks.SelectedItem, ListElement).ID)
+                                 End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub TurningFitsTheTabsAndAsksTheFeedbackWindowAgain()
+        WithControlScreen(False, Sub(c, server)
+                                     Tap(c.panelTab, CInt(c.panelTab.Width * 0.6), c.panelTab.Height \ 2)
+                                     Assert.True(server.Got("<< [Command RMKSelect 1;8]"))
+                                     c.ClientSize = New Size(320, 220)
+                                     Assert.True(server.Got("<< [Command RMKSelect 1;4]"))
+                                     Assert.Equal(c.tabRMK.Size, c.picRMK.Size)
+                                     Tap(c.panelTab, c.panelTab.Width \ 2, CInt(c.panelTab.Height * 0.2))
+                                     Assert.Equal(c.tabLok.Size, c.picBackGround.Size)
+                                     Assert.Equal(c.tabLok.Width, c.cmbLoks.Width)
+                                     Assert.False(c.picSlider.Visible Or Not c.picHalt.Visible)
+                                     c.ClientSize = New Size(240, 268)
+                                     Assert.True(c.picSlider.Visible)
+                                 End Sub)
+    End Sub
+
+    <Fact>
     Public Sub VibrationAndStandbyOptionsToggleAreSavedAndHold()
         WithControlScreen(False, Sub(c, server)
                                      c.cmdVibra.PerformClick()
