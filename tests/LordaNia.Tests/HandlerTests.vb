@@ -63,6 +63,9 @@ Public Class HandlerTests
                                      c.ClientSize = New Size(320, 220)
                                      Assert.True(server.Got("<< [Command RMKSelect 1;4]"))
                                      Assert.Equal(c.tabRMK.Size, c.picRMK.Size)
+                                     ' The background reaches the right edge too.
+                                     Dim rmk As Bitmap = CType(c.picRMK.Image, Bitmap)
+                                     Assert.Equal(rmk.GetPixel(3, 5), rmk.GetPixel(rmk.Width - 3, 5))
                                      Tap(c.panelTab, c.panelTab.Width \ 2, CInt(c.panelTab.Height * 0.2))
                                      Assert.Equal(c.tabLok.Size, c.picBackGround.Size)
                                      Assert.Equal(c.tabLok.Width, c.cmbLoks.Width)
