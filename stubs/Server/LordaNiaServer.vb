@@ -46,7 +46,7 @@ Module LordaNiaServer
         Public Arts As New List(Of Artikel), Soll As New List(Of Integer)   ' set: Arts(i).Route = ID
     End Class
 
-    ReadOnly Lk As New Object
+    ReadOnly Sperre As New Object
     ReadOnly Loks As New List(Of Lok), Arts As New List(Of Artikel), Felder As New List(Of Feld), Routen As New List(Of Route)
     ReadOnly Tasks As New SortedDictionary(Of Integer, String)
     ReadOnly Rmk(248) As Integer                  ' feedback modules 1..248, 8 contacts each
@@ -65,10 +65,10 @@ Module LordaNiaServer
         "               \              ",
         "                \             ",
         "                 --------]    "}
-    Const TextX = 1, TextY = 0, AutoX = 27, AutoY = 0, CountX = 28, CountY = 0
+    Const TextX As Integer = 1, TextY As Integer = 0, AutoX As Integer = 27, AutoY As Integer = 0, CountX As Integer = 28, CountY As Integer = 0
 
     ' Connection state, reset for each client.
-    Dim Cli As TcpClient, Strm As NetworkStream
+    Dim Client As TcpClient, Datenstrom As NetworkStream
     Dim Modus As String = ""                      ' "list" after MaList, "plan" after GPlan
     Dim RmkStart, RmkAnz As Integer, TasksOn As Boolean
     Dim SymBytes As Byte(), SymPos As Integer
@@ -99,151 +99,273 @@ Module LordaNiaServer
         NeuerArtikel(10, 1, "L1", "Bahnhofslicht", "DCC", "30", 12, "L", 0, 11, 2)
 
         ' first cell x, y, cells, name, locomotive on it, its direction, feedback module, bit
-        Dim A = NeuesFeld(4, 3, 3, "Gleis 1", 1, 2, 1, 0)
-        Dim B = NeuesFeld(20, 3, 3, "Gleis 2", 0, 0, 1, 1)
-        Dim C = NeuesFeld(18, 6, 3, "Gleis 3", 2, 2, 1, 2)
+        Dim A As Feld = NeuesFeld(4, 3, 3, "Gleis 1", 1, 2, 1, 0)
+        Dim B As Feld = NeuesFeld(20, 3, 3, "Gleis 2", 0, 0, 1, 1)
+        Dim C As Feld = NeuesFeld(18, 6, 3, "Gleis 3", 2, 2, 1, 2)
         NeuesFeld(20, 9, 1, "Gleis 4", 3, 0, 1, 3)
 
         ' id, text, from, to, articles and the states the route sets
         NeueRoute(1, "Gleis 1 - Gleis 2", A, B, "W1=0,W3=0,S1=1,V1=1")
         NeueRoute(2, "Gleis 1 - Gleis 3", A, C, "W1=1,K1=0,W2=0,S1=1,V1=1")
 
-        Rmk(1) = &HD : Rmk(2) = &H21 : Rmk(5) = &H80    ' contacts 1.0, 1.2, 1.3: the occupied fields
-        Tasks.Add(1, "Wagen aus Gleis 4 abholen;08:15") : TaskNr = 1
+        Rmk(1) = &HD                                    ' contacts 1.0, 1.2, 1.3: the occupied fields
+        Rmk(2) = &H21
+        Rmk(5) = &H80
+        Tasks.Add(1, "Wagen aus Gleis 4 abholen;08:15")
+        TaskNr = 1
     End Sub
 
-    Sub NeueLok(id As Integer, br As String, adr As Integer, dectyp As Integer, sid As Integer, uid As String, vmax As Integer, descr As String, fdAdr As Integer, icons As String, fdIcons As String)
-        Dim l As New Lok With {.ID = id, .BR = br, .Adr = adr, .DecTyp = dectyp, .MFXSid = sid, .MFXUid = uid, .VMax = vmax, .Descr = descr, .FDAdr = fdAdr}
-        Dim i = 0
-        For Each s In icons.Split(","c) : l.Icons(i) = Val(s) : i += 1 : Next
-        i = 0
-        If fdIcons <> "" Then For Each s In fdIcons.Split(","c) : l.FDIcons(i) = Val(s) : i += 1 : Next
-        Loks.Add(l)
+    Sub NeueLok(ByVal ID As Integer, ByVal BR As String, ByVal Adr As Integer, ByVal DecTyp As Integer, ByVal SID As Integer, ByVal UID As String, ByVal VMax As Integer, ByVal Descr As String, ByVal FDAdr As Integer, ByVal Icons As String, ByVal FDIcons As String)
+        Dim Lok As New Lok
+        Lok.ID = ID
+        Lok.BR = BR
+        Lok.Adr = Adr
+        Lok.DecTyp = DecTyp
+        Lok.MFXSid = SID
+        Lok.MFXUid = UID
+        Lok.VMax = VMax
+        Lok.Descr = Descr
+        Lok.FDAdr = FDAdr
+        Symbole(Icons, Lok.Icons)
+        If FDIcons <> "" Then Symbole(FDIcons, Lok.FDIcons)
+        Loks.Add(Lok)
     End Sub
 
-    Sub NeuerArtikel(x As Integer, y As Integer, name As String, bez As String, digi As String, adr As String, sort As Integer, kenn As String, sym As Integer, main As Integer, states As Integer)
-        Arts.Add(New Artikel With {.X = x, .Y = y, .Name = name, .Bez = bez, .Digi = digi, .Adr = adr, .MaSort = sort, .Kenn = kenn, .SymNr = sym, .Main = main, .States = states})
+    ' "1,2,8" into Ziel(0), Ziel(1), Ziel(2).
+    Sub Symbole(ByVal Liste As String, ByVal Ziel() As Integer)
+        Dim Teile() As String = Liste.Split(","c)
+        For Index As Integer = 0 To Teile.Length - 1
+            Ziel(Index) = Val(Teile(Index))
+        Next
     End Sub
 
-    Function NeuesFeld(x As Integer, y As Integer, len As Integer, name As String, lok As Integer, dir As Integer, modul As Integer, bit As Integer) As Feld
-        Dim f As New Feld With {.X = x, .Y = y, .Len = len, .Name = name, .LokID = lok, .Dir = dir, .Modul = modul, .Bit = bit}
-        Felder.Add(f)
-        Return f
+    Sub NeuerArtikel(ByVal X As Integer, ByVal Y As Integer, ByVal Name As String, ByVal Bez As String, ByVal Digi As String, ByVal Adr As String, ByVal MaSort As Integer, ByVal Kenn As String, ByVal SymNr As Integer, ByVal Main As Integer, ByVal States As Integer)
+        Dim Artikel As New Artikel
+        Artikel.X = X
+        Artikel.Y = Y
+        Artikel.Name = Name
+        Artikel.Bez = Bez
+        Artikel.Digi = Digi
+        Artikel.Adr = Adr
+        Artikel.MaSort = MaSort
+        Artikel.Kenn = Kenn
+        Artikel.SymNr = SymNr
+        Artikel.Main = Main
+        Artikel.States = States
+        Arts.Add(Artikel)
+    End Sub
+
+    Function NeuesFeld(ByVal X As Integer, ByVal Y As Integer, ByVal Len As Integer, ByVal Name As String, ByVal LokID As Integer, ByVal Dir As Integer, ByVal Modul As Integer, ByVal Bit As Integer) As Feld
+        Dim Feld As New Feld
+        Feld.X = X
+        Feld.Y = Y
+        Feld.Len = Len
+        Feld.Name = Name
+        Feld.LokID = LokID
+        Feld.Dir = Dir
+        Feld.Modul = Modul
+        Feld.Bit = Bit
+        Felder.Add(Feld)
+        Return Feld
     End Function
 
-    Sub NeueRoute(id As Integer, text As String, von As Feld, nach As Feld, stell As String)
-        Dim r As New Route With {.ID = id, .Text = text, .Von = von, .Nach = nach}
-        For Each s In stell.Split(","c)
-            r.Arts.Add(Arts.Find(Function(a) a.Name = s.Split("="c)(0)))
-            r.Soll.Add(Val(s.Split("="c)(1)))
+    Sub NeueRoute(ByVal ID As Integer, ByVal Text As String, ByVal Von As Feld, ByVal Nach As Feld, ByVal Stellung As String)
+        Dim Route As New Route
+        Route.ID = ID
+        Route.Text = Text
+        Route.Von = Von
+        Route.Nach = Nach
+        For Each Eintrag As String In Stellung.Split(","c)
+            Dim Teile() As String = Eintrag.Split("="c)
+            For Each Artikel As Artikel In Arts
+                If Artikel.Name = Teile(0) Then
+                    Route.Arts.Add(Artikel)
+                    Exit For
+                End If
+            Next
+            Route.Soll.Add(Val(Teile(1)))
         Next
-        Routen.Add(r)
+        Routen.Add(Route)
     End Sub
 #End Region
 
 #Region "State as the client reads it"
-    Function FindLok(id As Integer) As Lok
-        Return Loks.Find(Function(l) l.ID = id)
+    Function FindLok(ByVal ID As Integer) As Lok
+        For Each Lok As Lok In Loks
+            If Lok.ID = ID Then Return Lok
+        Next
+        Return Nothing
     End Function
 
-    Function FindArt(x As Integer, y As Integer) As Artikel
-        Return Arts.Find(Function(a) a.X = x And a.Y = y)
+    Function FindArt(ByVal X As Integer, ByVal Y As Integer) As Artikel
+        For Each Artikel As Artikel In Arts
+            If Artikel.X = X And Artikel.Y = Y Then Return Artikel
+        Next
+        Return Nothing
     End Function
 
-    Function FeldAt(x As Integer, y As Integer) As Feld
-        Return Felder.Find(Function(f) f.Y = y And x >= f.X And x < f.X + f.Len)
+    Function FeldAt(ByVal X As Integer, ByVal Y As Integer) As Feld
+        For Each Feld As Feld In Felder
+            If Feld.Y = Y And X >= Feld.X And X < Feld.X + Feld.Len Then Return Feld
+        Next
+        Return Nothing
     End Function
 
-    Function LokZeile(l As Lok) As String     ' LokList / LokAdd entry
-        Return l.ID & ";" & l.BR & ";" & l.DecTyp & ";" & l.Adr & ";" & l.MFXSid & ";" & l.MFXUid & ";" &
-            l.FDAdr & ";" & If(l.FDAdr > 0, 1, 0) & ";0;"
+    Function LokZeile(ByVal Lok As Lok) As String     ' LokList / LokAdd entry
+        Dim MitFD As Integer = 0
+        If Lok.FDAdr > 0 Then MitFD = 1
+        Return Lok.ID & ";" & Lok.BR & ";" & Lok.DecTyp & ";" & Lok.Adr & ";" & Lok.MFXSid & ";" & Lok.MFXUid & ";" &
+            Lok.FDAdr & ";" & MitFD & ";0;"
     End Function
 
-    Function LokInfo(l As Lok) As String
+    Function LokInfo(ByVal Lok As Lok) As String
         ' Measuring points of speed steps 0..28 in km/h * 1000, forward and backward in turn,
         ' then the icons of F0..F16, FD F0..F16, F17..F28, FD F17..F28.
-        Dim s As New StringBuilder(CStr(l.ID))
-        For i = 0 To 28 : s.Append(";" & (l.VMax * 1000 * i \ 28) & ";" & (l.VMax * 950 * i \ 28)) : Next
-        For i = 0 To 16 : s.Append(";" & l.Icons(i)) : Next
-        For i = 0 To 16 : s.Append(";" & l.FDIcons(i)) : Next
-        For i = 17 To 28 : s.Append(";" & l.Icons(i)) : Next
-        For i = 17 To 28 : s.Append(";" & l.FDIcons(i)) : Next
-        Return s.ToString()
+        Dim Info As New StringBuilder(CStr(Lok.ID))
+        For Stufe As Integer = 0 To 28
+            Info.Append(";" & (Lok.VMax * 1000 * Stufe \ 28) & ";" & (Lok.VMax * 950 * Stufe \ 28))
+        Next
+        For Index As Integer = 0 To 16
+            Info.Append(";" & Lok.Icons(Index))
+        Next
+        For Index As Integer = 0 To 16
+            Info.Append(";" & Lok.FDIcons(Index))
+        Next
+        For Index As Integer = 17 To 28
+            Info.Append(";" & Lok.Icons(Index))
+        Next
+        For Index As Integer = 17 To 28
+            Info.Append(";" & Lok.FDIcons(Index))
+        Next
+        Return Info.ToString()
     End Function
 
-    Function LokState(l As Lok) As String     ' id;f|r;SollG;IstG;km/h;F0..F28
-        Dim kmh = CInt(l.VMax * l.IstG / 1000 * If(l.Fwd, 1, 0.95))
-        Return l.ID & ";" & If(l.Fwd, "f", "r") & ";" & l.SollG & ";" & l.IstG & ";" & kmh & ";" & String.Join(";", l.F)
+    Function LokState(ByVal Lok As Lok) As String     ' id;f|r;SollG;IstG;km/h;F0..F28
+        Dim Faktor As Double = 0.95                     ' backward
+        If Lok.Fwd Then Faktor = 1
+        Dim KMH As Integer = CInt(Lok.VMax * Lok.IstG / 1000 * Faktor)
+        Return Lok.ID & ";" & Fahrtrichtung(Lok) & ";" & Lok.SollG & ";" & Lok.IstG & ";" & KMH & ";" & String.Join(";", Lok.F)
     End Function
 
-    Function FDState(l As Lok) As String      ' id;f|r;F0..F28
-        Return l.ID & ";" & If(l.Fwd, "f", "r") & ";" & String.Join(";", l.FDF)
+    Function FDState(ByVal Lok As Lok) As String      ' id;f|r;F0..F28
+        Return Lok.ID & ";" & Fahrtrichtung(Lok) & ";" & String.Join(";", Lok.FDF)
     End Function
 
-    Function MaZeile(a As Artikel) As String  ' x;y;Name;Bez;System;Adr;MaSort;Kenn;Symbol;State
-        Return a.X & ";" & a.Y & ";" & a.Name & ";" & a.Bez & ";" & a.Digi & ";" & a.Adr & ";" & a.MaSort & ";" & a.Kenn & ";" & a.SymNr & ";" & a.State
+    Function Fahrtrichtung(ByVal Lok As Lok) As String
+        If Lok.Fwd Then Return "f"
+        Return "r"
     End Function
 
-    Function Kontakt(m As Integer, b As Integer) As Boolean
-        Return (Rmk(m) And (1 << b)) <> 0
+    Function MaZeile(ByVal Artikel As Artikel) As String  ' x;y;Name;Bez;System;Adr;MaSort;Kenn;Symbol;State
+        Return Artikel.X & ";" & Artikel.Y & ";" & Artikel.Name & ";" & Artikel.Bez & ";" & Artikel.Digi & ";" & Artikel.Adr & ";" & Artikel.MaSort & ";" & Artikel.Kenn & ";" & Artikel.SymNr & ";" & Artikel.State
     End Function
 
-    Function FeldText(f As Feld) As String
-        If f.LokID = 0 Then Return f.Block
+    Function Kontakt(ByVal Modul As Integer, ByVal Bit As Integer) As Boolean
+        Return (Rmk(Modul) And (1 << Bit)) <> 0
+    End Function
+
+    ' The occupied mark of a train-number cell: 8 while its contact is on.
+    Function Beleg(ByVal Modul As Integer, ByVal Bit As Integer) As Integer
+        If Kontakt(Modul, Bit) Then Return 8
+        Return 0
+    End Function
+
+    Function FeldText(ByVal Feld As Feld) As String
+        If Feld.LokID = 0 Then Return Feld.Block
         ' First digit: colour code, 1 = X, 2 = Z. A 3000 cell then takes a background digit and a
         ' number of up to 3 digits; a longer field shows the text as it is.
-        Dim j = If(f.Block.Contains("X"), 1, 0) + If(f.Block.Contains("Z"), 2, 0)
-        Dim l = FindLok(f.LokID)
-        If f.Len = 1 Then Return j & "0" & (l.Adr Mod 1000)
-        Return j & If(f.Dir = 1, "<", "") & l.BR & If(f.Dir = 2, ">", "")
+        Dim Farbe As Integer = 0
+        If Feld.Block.Contains("X") Then Farbe += 1
+        If Feld.Block.Contains("Z") Then Farbe += 2
+        Dim Lok As Lok = FindLok(Feld.LokID)
+        If Feld.Len = 1 Then Return Farbe & "0" & (Lok.Adr Mod 1000)
+        Dim Links As String = ""
+        Dim Rechts As String = ""
+        If Feld.Dir = 1 Then Links = "<"
+        If Feld.Dir = 2 Then Rechts = ">"
+        Return Farbe & Links & Lok.BR & Rechts
     End Function
 
     Function ZuegeImPlan() As Integer
-        Return Felder.FindAll(Function(f) f.LokID > 0).Count
+        Dim Anzahl As Integer = 0
+        For Each Feld As Feld In Felder
+            If Feld.LokID > 0 Then Anzahl += 1
+        Next
+        Return Anzahl
     End Function
 
     ' One plan cell as GPlanPart and GPlanUpdate carry it: x;y;Kenn;MainType;SubType;Text;Beleg.
     ' "" for an empty cell.
-    Function Zelle(x As Integer, y As Integer) As String
-        Dim k = "", m = -1, s = 0, t = "", b = 0
-        Dim a = FindArt(x, y), f = FeldAt(x, y)
-        If a IsNot Nothing Then
-            k = a.Kenn : m = a.Main : s = a.State
-        ElseIf f IsNot Nothing Then
-            k = "R" : s = f.LokID : t = FeldText(f) : b = If(Kontakt(f.Modul, f.Bit), 8, 0)
-            m = If(f.Len = 1, 3000, If(x = f.X, 3001, If(x = f.X + 1, 3003, 3004)))
-        ElseIf x = TextX And y = TextY Then
-            k = "T" : m = 2010 : s = 30 * 8192 + 700 : t = "255255255Bahnhof Lordania"
-        ElseIf x = AutoX And y = AutoY Then
-            k = "T" : m = 4010 : s = ZuegeImPlan()
-        ElseIf x = CountX And y = CountY Then
-            k = "C" : m = 4010 : s = Zaehler : t = "000100000255255000"
-        ElseIf y < Gleis.Length AndAlso x < Gleis(y).Length AndAlso Gleis(y)(x) <> " "c Then
-            m = 1 : s = "-|\/[]".IndexOf(Gleis(y)(x))
+    Function Zelle(ByVal X As Integer, ByVal Y As Integer) As String
+        Dim Kenn As String = ""
+        Dim MainType As Integer = -1
+        Dim SubType As Integer = 0
+        Dim Text As String = ""
+        Dim Belegt As Integer = 0
+        Dim Artikel As Artikel = FindArt(X, Y)
+        Dim Feld As Feld = FeldAt(X, Y)
+        If Artikel IsNot Nothing Then
+            Kenn = Artikel.Kenn
+            MainType = Artikel.Main
+            SubType = Artikel.State
+        ElseIf Feld IsNot Nothing Then
+            Kenn = "R"
+            SubType = Feld.LokID
+            Text = FeldText(Feld)
+            Belegt = Beleg(Feld.Modul, Feld.Bit)
+            If Feld.Len = 1 Then
+                MainType = 3000
+            ElseIf X = Feld.X Then
+                MainType = 3001
+            ElseIf X = Feld.X + 1 Then
+                MainType = 3003
+            Else
+                MainType = 3004
+            End If
+        ElseIf X = TextX And Y = TextY Then
+            Kenn = "T"
+            MainType = 2010
+            SubType = 30 * 8192 + 700
+            Text = "255255255Bahnhof Lordania"
+        ElseIf X = AutoX And Y = AutoY Then
+            Kenn = "T"
+            MainType = 4010
+            SubType = ZuegeImPlan()
+        ElseIf X = CountX And Y = CountY Then
+            Kenn = "C"
+            MainType = 4010
+            SubType = Zaehler
+            Text = "000100000255255000"
+        ElseIf Y < Gleis.Length AndAlso X < Gleis(Y).Length AndAlso Gleis(Y)(X) <> " "c Then
+            MainType = 1
+            SubType = "-|\/[]".IndexOf(Gleis(Y)(X))
         End If
-        If m < 0 Then Return ""
-        Return x & ";" & y & ";" & k & ";" & m & ";" & s & ";" & t & ";" & b
+        If MainType < 0 Then Return ""
+        Return X & ";" & Y & ";" & Kenn & ";" & MainType & ";" & SubType & ";" & Text & ";" & Belegt
     End Function
 #End Region
 
 #Region "Sending"
-    Sub Log(s As String)
-        Console.WriteLine(s)
+    Sub Log(ByVal Zeile As String)
+        Console.WriteLine(Zeile)
         Console.Out.Flush()
     End Sub
 
-    Sub Send(msg As String)
-        SyncLock Lk
-            Dim shown = msg
-            If msg.StartsWith("[Reply Stream ") Then
-                Dim p = msg.IndexOf(";"c, msg.IndexOf(";"c) + 1)
-                shown = msg.Substring(0, p + 1) & "<" & (msg.Length - p - 2) & " base64 chars>]"
+    Sub Send(ByVal Message As String)
+        SyncLock Sperre
+            Dim Gezeigt As String = Message
+            If Message.StartsWith("[Reply Stream ") Then
+                Dim SemiPos As Integer = Message.IndexOf(";"c, Message.IndexOf(";"c) + 1)
+                Gezeigt = Message.Substring(0, SemiPos + 1) & "<" & (Message.Length - SemiPos - 2) & " base64 chars>]"
             End If
-            If Strm Is Nothing Then Log(">> (no client) " & shown) : Return
-            Log(">> " & shown)
-            Dim bytes = Encoding.UTF8.GetBytes(msg)
+            If Datenstrom Is Nothing Then
+                Log(">> (no client) " & Gezeigt)
+                Return
+            End If
+            Log(">> " & Gezeigt)
+            Dim sendBytes As Byte() = Encoding.UTF8.GetBytes(Message)
             Try
-                Strm.Write(bytes, 0, bytes.Length)
+                Datenstrom.Write(sendBytes, 0, sendBytes.Length)
             Catch ex As Exception
                 Log("-- send failed: " & ex.Message)
             End Try
@@ -251,186 +373,350 @@ Module LordaNiaServer
     End Sub
 
     ' The length field is the count of base64 characters: the client's Pos2 lands on the "]".
-    Sub SendStream(name As String, data As Byte())
-        Dim b64 = Convert.ToBase64String(data)
-        Send("[Reply Stream " & b64.Length & ";" & name & ";" & b64 & "]")
+    Sub SendStream(ByVal Name As String, ByVal Daten As Byte())
+        Dim Base64 As String = Convert.ToBase64String(Daten)
+        Send("[Reply Stream " & Base64.Length & ";" & Name & ";" & Base64 & "]")
     End Sub
 
-    Sub PlanUpdate(cells As IEnumerable(Of String))
-        If Modus <> "plan" Then Return
-        Dim z = String.Join("|", cells.Where(Function(c) c <> ""))
-        If z <> "" Then Send("[Event GPlanUpdate " & z & "]")
-    End Sub
-
-    Sub ArtikelGeaendert(list As List(Of Artikel))
-        If Modus = "list" Then Send("[Event MaCmd " & String.Join("|", list.Select(Function(a) a.X & ";" & a.Y & ";" & a.State)) & "]")
-        PlanUpdate(list.Select(Function(a) Zelle(a.X, a.Y)))
-    End Sub
-
-    Sub FeldGeaendert(ParamArray fs As Feld())
-        Dim cells As New List(Of String)
-        For Each f In fs
-            If f Is Nothing Then Continue For
-            For i = 0 To f.Len - 1 : cells.Add(Zelle(f.X + i, f.Y)) : Next
+    ' The entries joined by "|" in groups of at most Anzahl, as MaList and GPlanPart carry them.
+    Function Gruppen(ByVal Eintraege As List(Of String), ByVal Anzahl As Integer) As List(Of String)
+        Dim Teile As New List(Of String)
+        For Index As Integer = 0 To Eintraege.Count - 1 Step Anzahl
+            Teile.Add(String.Join("|", Eintraege.ToArray(), Index, Math.Min(Anzahl, Eintraege.Count - Index)))
         Next
-        cells.Add(Zelle(AutoX, AutoY))
-        PlanUpdate(cells)
+        Return Teile
+    End Function
+
+    Sub PlanUpdate(ByVal ParamArray Zellen() As String)
+        If Modus <> "plan" Then Return
+        Dim Gefuellt As New List(Of String)
+        For Each Eintrag As String In Zellen
+            If Eintrag <> "" Then Gefuellt.Add(Eintrag)
+        Next
+        If Gefuellt.Count > 0 Then Send("[Event GPlanUpdate " & String.Join("|", Gefuellt.ToArray()) & "]")
     End Sub
 
-    Sub RmkSenden(m As Integer)
-        If m >= RmkStart And m < RmkStart + RmkAnz Then Send("[Event RMKState " & m & ";" & Rmk(m).ToString("X2") & ";" & Rmk(m).ToString("X2") & "]")
+    Sub ArtikelGeaendert(ByVal ParamArray Geaendert() As Artikel)
+        Dim Zustaende As New List(Of String)
+        Dim Zellen As New List(Of String)
+        For Each Artikel As Artikel In Geaendert
+            Zustaende.Add(Artikel.X & ";" & Artikel.Y & ";" & Artikel.State)
+            Zellen.Add(Zelle(Artikel.X, Artikel.Y))
+        Next
+        If Modus = "list" Then Send("[Event MaCmd " & String.Join("|", Zustaende.ToArray()) & "]")
+        PlanUpdate(Zellen.ToArray())
     End Sub
 
-    Sub LokGeaendert(l As Lok)
-        Send("[Event LokState " & LokState(l) & "]")
+    Sub FeldGeaendert(ByVal ParamArray Geaendert() As Feld)
+        Dim Zellen As New List(Of String)
+        For Each Feld As Feld In Geaendert
+            If Feld IsNot Nothing Then
+                For Index As Integer = 0 To Feld.Len - 1
+                    Zellen.Add(Zelle(Feld.X + Index, Feld.Y))
+                Next
+            End If
+        Next
+        Zellen.Add(Zelle(AutoX, AutoY))
+        PlanUpdate(Zellen.ToArray())
     End Sub
 
-    Sub SendZugDirSel(x As Integer, y As Integer, l As Lok, vorhanden As Boolean)
+    Sub RmkSenden(ByVal Modul As Integer)
+        If Modul >= RmkStart And Modul < RmkStart + RmkAnz Then
+            Send("[Event RMKState " & Modul & ";" & Rmk(Modul).ToString("X2") & ";" & Rmk(Modul).ToString("X2") & "]")
+        End If
+    End Sub
+
+    Sub LokGeaendert(ByVal Lok As Lok)
+        Send("[Event LokState " & LokState(Lok) & "]")
+    End Sub
+
+    Sub SendZugDirSel(ByVal X As Integer, ByVal Y As Integer, ByVal Lok As Lok, ByVal Vorhanden As Boolean)
         ' Name: ZugDirSel#SelectY#Dir1#Dir2#X#Y#LokID#present; left half of the picture = Dir1.
-        SendStream("ZugDirSel#0#1#2#" & x & "#" & y & "#" & l.ID & "#" & If(vorhanden, 1, 0), Bytes(LokBild(l), ImageFormat.Png))
+        Dim VorhandenNr As Integer = 0
+        If Vorhanden Then VorhandenNr = 1
+        SendStream("ZugDirSel#0#1#2#" & X & "#" & Y & "#" & Lok.ID & "#" & VorhandenNr, Bytes(LokBild(Lok), ImageFormat.Png))
+    End Sub
+
+    ' Track power off or on, as the client's Stop and Go and the typed stop and go ask.
+    Sub Strom(ByVal Ein As Boolean)
+        SysGo = Ein
+        If Ein Then Send("[Event Go]") Else Send("[Event Stop]")
     End Sub
 #End Region
 
 #Region "Commands from the client"
-    Sub Handle(frame As String)
-        Dim inner = frame.Substring(1, frame.Length - 2)
-        Dim p1 = inner.IndexOf(" "c)
-        If p1 < 0 Then Return
-        Dim kw = inner.Substring(0, p1), rest = inner.Substring(p1 + 1)
-        Dim p2 = rest.IndexOf(" "c)
-        Dim act = If(p2 < 0, rest, rest.Substring(0, p2)), daten = If(p2 < 0, "", rest.Substring(p2 + 1))
-        If kw <> "Command" Then Return                       ' Info lines: taken in silence
-        Dim d = daten.Split(";"c)
-        Dim l As Lok = Nothing
-        If act.StartsWith("Lok") Or act.StartsWith("FD") Then
-            l = FindLok(Val(d(0)))
-            If l Is Nothing And act <> "LokList" And act <> "LokDescrList" Then Log("-- no locomotive " & d(0)) : Return
+    Sub Handle(ByVal Eintrag As String)
+        Dim Inhalt As String = Eintrag.Substring(1, Eintrag.Length - 2)
+        Dim SpacePos As Integer = Inhalt.IndexOf(" "c)
+        If SpacePos < 0 Then Return
+        Dim KeyWord As String = Inhalt.Substring(0, SpacePos)
+        Dim Rest As String = Inhalt.Substring(SpacePos + 1)
+        Dim SpacePos2 As Integer = Rest.IndexOf(" "c)
+        Dim Aktion As String = Rest
+        Dim Daten As String = ""
+        If SpacePos2 >= 0 Then
+            Aktion = Rest.Substring(0, SpacePos2)
+            Daten = Rest.Substring(SpacePos2 + 1)
         End If
-        Select Case act
-            Case "FuncIcons" : SendStream("FuncIcons", Bytes(FuncSheet(), ImageFormat.Png))
-            Case "SysStatus" : Send(If(SysGo, "[Reply Go]", "[Reply Stop]"))
-            Case "AutomatikState" : Send("[Reply AutomatikState " & Auto & "]")
-            Case "AutomatikStart" : Auto = 2 : Send("[Event AutomatikState 2]")
-            Case "AutomatikStop" : Auto = 1 : Send("[Event AutomatikState 1]")
+        If KeyWord <> "Command" Then Return                  ' Info lines: taken in silence
+        Dim NDaten() As String = Daten.Split(";"c)
+        Dim Lok As Lok = Nothing
+        If Aktion.StartsWith("Lok") Or Aktion.StartsWith("FD") Then
+            Lok = FindLok(Val(NDaten(0)))
+            If Lok Is Nothing And Aktion <> "LokList" And Aktion <> "LokDescrList" Then
+                Log("-- no locomotive " & NDaten(0))
+                Return
+            End If
+        End If
+        Select Case Aktion
+            Case "FuncIcons"
+                SendStream("FuncIcons", Bytes(FuncSheet(), ImageFormat.Png))
+            Case "SysStatus"
+                If SysGo Then Send("[Reply Go]") Else Send("[Reply Stop]")
+            Case "AutomatikState"
+                Send("[Reply AutomatikState " & Auto & "]")
+            Case "AutomatikStart"
+                Auto = 2
+                Send("[Event AutomatikState 2]")
+            Case "AutomatikStop"
+                Auto = 1
+                Send("[Event AutomatikState 1]")
             Case "TaskEnable"
                 TasksOn = True
-                For Each t In Tasks : Send("[Event NewTask " & t.Key & ";" & t.Value & "]") : Next
-            Case "LokList" : Send("[Reply LokList " & String.Join("|", Loks.Select(Function(x) LokZeile(x))) & "]")
-            Case "LokDescrList" : Send("[Reply LokDescr " & String.Join("|", Loks.Select(Function(x) x.ID & ";" & x.Descr)) & "]")
-            Case "LokInfo" : Send("[Reply LokInfo " & LokInfo(l) & "]")
-            Case "LokState" : Send("[Reply LokState " & LokState(l) & "]")
-            Case "FDState" : If l.FDAdr > 0 Then Send("[Reply FDState " & FDState(l) & "]") Else Log("-- no FD decoder")
-            Case "LokSpeed" : l.SollG = Math.Max(0, Math.Min(1000, CInt(Val(d(1))))) : LokGeaendert(l)
-            Case "LokFunction" : l.F(Val(d(1))) = Val(d(2)) : LokGeaendert(l)
-            Case "FDFunction" : l.FDF(Val(d(1))) = Val(d(2)) : Send("[Event FDState " & FDState(l) & "]")
+                For Each Task As KeyValuePair(Of Integer, String) In Tasks
+                    Send("[Event NewTask " & Task.Key & ";" & Task.Value & "]")
+                Next
+            Case "LokList"
+                Dim Zeilen As New List(Of String)
+                For Index As Integer = 0 To Loks.Count - 1
+                    Zeilen.Add(LokZeile(Loks(Index)))
+                Next
+                Send("[Reply LokList " & String.Join("|", Zeilen.ToArray()) & "]")
+            Case "LokDescrList"
+                Dim Zeilen As New List(Of String)
+                For Index As Integer = 0 To Loks.Count - 1
+                    Zeilen.Add(Loks(Index).ID & ";" & Loks(Index).Descr)
+                Next
+                Send("[Reply LokDescr " & String.Join("|", Zeilen.ToArray()) & "]")
+            Case "LokInfo"
+                Send("[Reply LokInfo " & LokInfo(Lok) & "]")
+            Case "LokState"
+                Send("[Reply LokState " & LokState(Lok) & "]")
+            Case "FDState"
+                If Lok.FDAdr > 0 Then Send("[Reply FDState " & FDState(Lok) & "]") Else Log("-- no FD decoder")
+            Case "LokSpeed"
+                Lok.SollG = Math.Max(0, Math.Min(1000, CInt(Val(NDaten(1)))))
+                LokGeaendert(Lok)
+            Case "LokFunction"
+                Lok.F(Val(NDaten(1))) = Val(NDaten(2))
+                LokGeaendert(Lok)
+            Case "FDFunction"
+                Lok.FDF(Val(NDaten(1))) = Val(NDaten(2))
+                Send("[Event FDState " & FDState(Lok) & "]")
             Case "LokDirection"
-                l.Fwd = If(d.Length > 1, d(1) = "f", Not l.Fwd)
-                LokGeaendert(l)
-                If l.FDAdr > 0 Then Send("[Event FDState " & FDState(l) & "]")
-            Case "Stop" : SysGo = False : Send("[Event Stop]")
-            Case "Go" : SysGo = True : Send("[Event Go]")
+                If NDaten.Length > 1 Then
+                    Lok.Fwd = (NDaten(1) = "f")
+                Else
+                    Lok.Fwd = Not Lok.Fwd
+                End If
+                LokGeaendert(Lok)
+                If Lok.FDAdr > 0 Then Send("[Event FDState " & FDState(Lok) & "]")
+            Case "Stop"
+                Strom(False)
+            Case "Go"
+                Strom(True)
             Case "MaList"
                 Modus = "list"
                 Send("[Reply MaClear]")
-                For i = 0 To Arts.Count - 1 Step 6
-                    Send("[Reply MaList " & String.Join("|", Arts.Skip(i).Take(6).Select(Function(x) MaZeile(x))) & "]")
+                Dim Zeilen As New List(Of String)
+                For Index As Integer = 0 To Arts.Count - 1
+                    Zeilen.Add(MaZeile(Arts(Index)))
+                Next
+                For Each Teil As String In Gruppen(Zeilen, 6)
+                    Send("[Reply MaList " & Teil & "]")
                 Next
             Case "MaDown", "MaUp"
-                Dim a = FindArt(Val(d(0)), Val(d(1)))
-                If a Is Nothing Then Log("-- no article at " & daten) : Return
-                If a.Route <> 0 Then
-                    If act = "MaDown" Then Send("[Reply MaLock]")
-                ElseIf a.Kenn = "P" Then                     ' the uncoupler acts while held
-                    a.State = If(act = "MaDown", 1, 0) : ArtikelGeaendert(New List(Of Artikel) From {a})
-                ElseIf act = "MaDown" Then
-                    a.State = (a.State + 1) Mod a.States : ArtikelGeaendert(New List(Of Artikel) From {a})
+                Dim Artikel As Artikel = FindArt(Val(NDaten(0)), Val(NDaten(1)))
+                If Artikel Is Nothing Then
+                    Log("-- no article at " & Daten)
+                    Return
+                End If
+                If Artikel.Route <> 0 Then
+                    If Aktion = "MaDown" Then Send("[Reply MaLock]")
+                ElseIf Artikel.Kenn = "P" Then                 ' the uncoupler acts while held
+                    If Aktion = "MaDown" Then Artikel.State = 1 Else Artikel.State = 0
+                    ArtikelGeaendert(Artikel)
+                ElseIf Aktion = "MaDown" Then
+                    Artikel.State = (Artikel.State + 1) Mod Artikel.States
+                    ArtikelGeaendert(Artikel)
                 End If
             Case "RMKSelect"
-                RmkStart = Val(d(0)) : RmkAnz = Val(d(1))
-                For m = Math.Max(1, RmkStart) To Math.Min(248, RmkStart + RmkAnz - 1) : RmkSenden(m) : Next
+                RmkStart = Val(NDaten(0))
+                RmkAnz = Val(NDaten(1))
+                For Modul As Integer = Math.Max(1, RmkStart) To Math.Min(248, RmkStart + RmkAnz - 1)
+                    RmkSenden(Modul)
+                Next
             Case "GbSymbolsBMP"
-                SymBytes = Bytes(TrackSheet(If(Val(daten) >= 4, CInt(Val(daten)), 16)), ImageFormat.Bmp) : SymPos = 0
+                Dim Groesse As Integer = 16
+                If Val(Daten) >= 4 Then Groesse = CInt(Val(Daten))
+                SymBytes = Bytes(TrackSheet(Groesse), ImageFormat.Bmp)
+                SymPos = 0
                 Send("[Reply GbSymbolsTotalLength " & SymBytes.Length & "]")
                 SymbolTeil("GbSymbolsStart")
             Case "GbSymbolsNext"
                 If SymBytes Is Nothing Then Return
-                If SymPos < SymBytes.Length Then SymbolTeil("GbSymbolsNext") Else Send("[Reply GbSymbolsEnd]") : SymBytes = Nothing
+                If SymPos < SymBytes.Length Then
+                    SymbolTeil("GbSymbolsNext")
+                Else
+                    Send("[Reply GbSymbolsEnd]")
+                    SymBytes = Nothing
+                End If
             Case "GPlan"
                 Modus = "plan"
-                PlanTeile.Clear() : PlanPos = 0
-                Dim cells As New List(Of String)
-                For y = 0 To PlanHoehe - 1
-                    For x = 0 To PlanBreite - 1
-                        Dim z = Zelle(x, y)
-                        If z <> "" Then cells.Add(z)
+                Dim Zellen As New List(Of String)
+                For Y As Integer = 0 To PlanHoehe - 1
+                    For X As Integer = 0 To PlanBreite - 1
+                        Dim PlanZelle As String = Zelle(X, Y)
+                        If PlanZelle <> "" Then Zellen.Add(PlanZelle)
                     Next
                 Next
-                For i = 0 To cells.Count - 1 Step 16 : PlanTeile.Add(String.Join("|", cells.Skip(i).Take(16))) : Next
+                PlanTeile = Gruppen(Zellen, 16)
                 Send("[Reply GPlanStart " & (PlanBreite - 1) & ";" & (PlanHoehe - 1) & "]")
-                Send("[Reply GPlanPart " & PlanTeile(0) & "]") : PlanPos = 1
+                Send("[Reply GPlanPart " & PlanTeile(0) & "]")
+                PlanPos = 1
             Case "GbPlanNext"
                 If PlanPos < PlanTeile.Count Then
-                    Send("[Reply GPlanPart " & PlanTeile(PlanPos) & "]") : PlanPos += 1
+                    Send("[Reply GPlanPart " & PlanTeile(PlanPos) & "]")
+                    PlanPos += 1
                 ElseIf PlanPos = PlanTeile.Count Then
-                    Send("[Reply GPlanEnd]") : PlanPos += 1
+                    Send("[Reply GPlanEnd]")
+                    PlanPos += 1
                 End If
             Case "RouteList"
-                Dim f1 = FeldAt(Val(d(0)), Val(d(1))), f2 = FeldAt(Val(d(2)), Val(d(3)))
-                Dim rs = Routen.FindAll(Function(r) r.Von Is f1 And r.Nach Is f2 And f1 IsNot Nothing)
-                If rs.Count = 0 Then Send("[Reply NoRouteList]") Else Send("[Reply RouteList " & String.Join("|", rs.Select(Function(r) r.ID & ";" & r.Text)) & "]")
-            Case "SwitchRoute" : RouteStellen(Routen.Find(Function(r) r.ID = Val(d(0))))
-            Case "SetZugNr" : SetZugNr(Val(d(0)), Val(d(1)), Val(d(2)), d(3), If(d.Length > 4, Val(d(4)), 0))
+                Dim StartFeld As Feld = FeldAt(Val(NDaten(0)), Val(NDaten(1)))
+                Dim ZielFeld As Feld = FeldAt(Val(NDaten(2)), Val(NDaten(3)))
+                Dim Zeilen As New List(Of String)
+                For Each Route As Route In Routen
+                    If Route.Von Is StartFeld And Route.Nach Is ZielFeld And StartFeld IsNot Nothing Then
+                        Zeilen.Add(Route.ID & ";" & Route.Text)
+                    End If
+                Next
+                If Zeilen.Count = 0 Then
+                    Send("[Reply NoRouteList]")
+                Else
+                    Send("[Reply RouteList " & String.Join("|", Zeilen.ToArray()) & "]")
+                End If
+            Case "SwitchRoute"
+                Dim Gewaehlt As Route = Nothing
+                For Each Route As Route In Routen
+                    If Route.ID = Val(NDaten(0)) Then
+                        Gewaehlt = Route
+                        Exit For
+                    End If
+                Next
+                RouteStellen(Gewaehlt)
+            Case "SetZugNr"
+                Dim Richtung As Integer = 0
+                If NDaten.Length > 4 Then Richtung = Val(NDaten(4))
+                SetZugNr(Val(NDaten(0)), Val(NDaten(1)), Val(NDaten(2)), NDaten(3), Richtung)
             Case "DeleteZugNr", "SetZNX", "SetZNZ", "SetZNNoBlock", "ChgZNBlockDir"
-                Dim f = FeldAt(Val(d(0)), Val(d(1)))
-                If f Is Nothing Then Log("-- no train-number field at " & daten) : Return
-                Select Case act
-                    Case "DeleteZugNr" : f.LokID = 0 : f.Dir = 0
-                    Case "SetZNX" : f.Block = "X"
-                    Case "SetZNZ" : f.Block = "Z"
-                    Case "SetZNNoBlock" : f.Block = ""
+                Dim Feld As Feld = FeldAt(Val(NDaten(0)), Val(NDaten(1)))
+                If Feld Is Nothing Then
+                    Log("-- no train-number field at " & Daten)
+                    Return
+                End If
+                Select Case Aktion
+                    Case "DeleteZugNr"
+                        Feld.LokID = 0
+                        Feld.Dir = 0
+                    Case "SetZNX"
+                        Feld.Block = "X"
+                    Case "SetZNZ"
+                        Feld.Block = "Z"
+                    Case "SetZNNoBlock"
+                        Feld.Block = ""
                     Case Else                                   ' X -> X> -> <X -> X
-                        Dim c = f.Block.Trim("<"c, ">"c)
-                        If c <> "" Then f.Block = If(f.Block = c, c & ">", If(f.Block.EndsWith(">"), "<" & c, c))
+                        Dim Block As String = Feld.Block.Trim("<"c, ">"c)
+                        If Block <> "" Then
+                            If Feld.Block = Block Then
+                                Feld.Block = Block & ">"
+                            ElseIf Feld.Block.EndsWith(">") Then
+                                Feld.Block = "<" & Block
+                            Else
+                                Feld.Block = Block
+                            End If
+                        End If
                 End Select
-                FeldGeaendert(f)
+                FeldGeaendert(Feld)
             Case "SetCounter"
-                If Val(d(0)) = CountX And Val(d(1)) = CountY Then Zaehler = Val(d(2)) : PlanUpdate({Zelle(CountX, CountY)})
-            Case "MessageDone" : Log("-- message " & d(0) & " answered " & Choose(Val(d(1)), "OK/Yes", "No", "Cancel"))
-            Case Else : Log("-- unknown command " & act)
+                If Val(NDaten(0)) = CountX And Val(NDaten(1)) = CountY Then
+                    Zaehler = Val(NDaten(2))
+                    PlanUpdate(Zelle(CountX, CountY))
+                End If
+            Case "MessageDone"
+                Log("-- message " & NDaten(0) & " answered " & Choose(Val(NDaten(1)), "OK/Yes", "No", "Cancel"))
+            Case Else
+                Log("-- unknown command " & Aktion)
         End Select
     End Sub
 
-    Sub SymbolTeil(name As String)
-        Dim n = Math.Min(32768, SymBytes.Length - SymPos)
-        Dim teil(n - 1) As Byte
-        Array.Copy(SymBytes, SymPos, teil, 0, n) : SymPos += n
-        SendStream(name, teil)
+    Sub SymbolTeil(ByVal Name As String)
+        Dim Anzahl As Integer = Math.Min(32768, SymBytes.Length - SymPos)
+        Dim Teil(Anzahl - 1) As Byte
+        Array.Copy(SymBytes, SymPos, Teil, 0, Anzahl)
+        SymPos += Anzahl
+        SendStream(Name, Teil)
     End Sub
 
-    Sub RouteStellen(r As Route)
-        If r Is Nothing Then Log("-- no such route") : Return
-        If r.Arts.Exists(Function(a) a.Route <> 0 And a.Route <> r.ID) Then Send("[Reply MaLock]") : Return
-        Dim geaendert As New List(Of Artikel)
-        For i = 0 To r.Arts.Count - 1
-            r.Arts(i).Route = r.ID
-            If r.Arts(i).State <> r.Soll(i) Then r.Arts(i).State = r.Soll(i) : geaendert.Add(r.Arts(i))
+    Sub RouteStellen(ByVal Route As Route)
+        If Route Is Nothing Then
+            Log("-- no such route")
+            Return
+        End If
+        For Each Artikel As Artikel In Route.Arts
+            If Artikel.Route <> 0 And Artikel.Route <> Route.ID Then
+                Send("[Reply MaLock]")
+                Return
+            End If
         Next
-        Log("-- route " & r.ID & " set; 'release' frees it")
-        If geaendert.Count > 0 Then ArtikelGeaendert(geaendert)
+        Dim Geaendert As New List(Of Artikel)
+        For Index As Integer = 0 To Route.Arts.Count - 1
+            Route.Arts(Index).Route = Route.ID
+            If Route.Arts(Index).State <> Route.Soll(Index) Then
+                Route.Arts(Index).State = Route.Soll(Index)
+                Geaendert.Add(Route.Arts(Index))
+            End If
+        Next
+        Log("-- route " & Route.ID & " set; 'release' frees it")
+        If Geaendert.Count > 0 Then ArtikelGeaendert(Geaendert.ToArray())
     End Sub
 
-    Sub SetZugNr(x As Integer, y As Integer, id As Integer, art As String, dir As Integer)
-        Dim f = FeldAt(x, y), l = FindLok(id)
-        If f Is Nothing Or l Is Nothing Then Log("-- no field or locomotive") : Return
-        Dim anderes = Felder.Find(Function(o) o.LokID = id And o IsNot f)
-        If art = "PIC" And anderes IsNot Nothing Then
-            Send("[Reply SetZugNrUsed " & x & ";" & y & ";" & id & "]")
-        ElseIf art = "PIC" Or art = "force" Then
-            SendZugDirSel(x, y, l, anderes IsNot Nothing)
-        ElseIf art = "FORCE" Then
-            If anderes IsNot Nothing Then anderes.LokID = 0 : anderes.Dir = 0
-            f.LokID = id : f.Dir = dir
-            FeldGeaendert(f, anderes)
+    Sub SetZugNr(ByVal X As Integer, ByVal Y As Integer, ByVal ID As Integer, ByVal Art As String, ByVal Dir As Integer)
+        Dim Feld As Feld = FeldAt(X, Y)
+        Dim Lok As Lok = FindLok(ID)
+        If Feld Is Nothing Or Lok Is Nothing Then
+            Log("-- no field or locomotive")
+            Return
+        End If
+        Dim Anderes As Feld = Nothing                   ' the field the locomotive is on already
+        For Each Eintrag As Feld In Felder
+            If Eintrag.LokID = ID And Eintrag IsNot Feld Then
+                Anderes = Eintrag
+                Exit For
+            End If
+        Next
+        If Art = "PIC" And Anderes IsNot Nothing Then
+            Send("[Reply SetZugNrUsed " & X & ";" & Y & ";" & ID & "]")
+        ElseIf Art = "PIC" Or Art = "force" Then
+            SendZugDirSel(X, Y, Lok, Anderes IsNot Nothing)
+        ElseIf Art = "FORCE" Then
+            If Anderes IsNot Nothing Then
+                Anderes.LokID = 0
+                Anderes.Dir = 0
+            End If
+            Feld.LokID = ID
+            Feld.Dir = Dir
+            FeldGeaendert(Feld, Anderes)
         End If
     End Sub
 #End Region
@@ -450,67 +736,96 @@ Module LordaNiaServer
         "  disconnect              Disconnect event, then close the connection" & vbLf &
         "  quit                    end the server"
 
-    Sub Eingabe(z As String)
-        Dim w = z.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
-        If w.Length = 0 Then Return
-        Dim rest2 = If(w.Length > 2, String.Join(" ", w.Skip(2)), "")
-        Select Case w(0).ToLower()
-            Case "help" : Log(Hilfe)
+    Sub Eingabe(ByVal Zeile As String)
+        Dim Worte() As String = Zeile.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+        If Worte.Length = 0 Then Return
+        Dim Rest As String = ""                         ' the words from the third on
+        If Worte.Length > 2 Then Rest = String.Join(" ", Worte, 2, Worte.Length - 2)
+        Select Case Worte(0).ToLower()
+            Case "help"
+                Log(Hilfe)
             Case "msg"
                 MsgNr += 1
-                Send("[Event Message " & MsgNr & ";" & Sauber(rest2) & ";" & Val(w(1)) & "]")
+                Send("[Event Message " & MsgNr & ";" & Sauber(Rest) & ";" & Val(Worte(1)) & "]")
             Case "task"
-                Select Case If(w.Length > 1, w(1), "")
+                Dim Was As String = ""
+                If Worte.Length > 1 Then Was = Worte(1)
+                Select Case Was
                     Case "add"
-                        TaskNr += 1 : Tasks(TaskNr) = Sauber(rest2) & ";" & Now.ToString("HH:mm")
+                        TaskNr += 1
+                        Tasks(TaskNr) = Sauber(Rest) & ";" & Now.ToString("HH:mm")
                         If TasksOn Then Send("[Event NewTask " & TaskNr & ";" & Tasks(TaskNr) & "]")
                     Case "remove"
-                        Tasks.Remove(Val(w(2)))
-                        If TasksOn Then Send("[Event RemoveTask " & Val(w(2)) & "]")
+                        Tasks.Remove(Val(Worte(2)))
+                        If TasksOn Then Send("[Event RemoveTask " & Val(Worte(2)) & "]")
                     Case "clear"
                         Tasks.Clear()
                         If TasksOn Then Send("[Event RemoveAllTasks]")
-                    Case Else : Log(Hilfe)
+                    Case Else
+                        Log(Hilfe)
                 End Select
             Case "contact"
-                Dim m = CInt(Val(w(1))), b = CInt(Val(w(2)))
-                If m < 1 Or m > RmkModule Or b < 0 Or b > 7 Then Log("-- modules 1.." & RmkModule & ", bits 0..7") : Return
-                Rmk(m) = Rmk(m) Xor (1 << b)
-                Log("-- contact " & m & "." & b & If(Kontakt(m, b), " on", " off"))
-                RmkSenden(m)
-                For Each f In Felder.FindAll(Function(x) x.Modul = m And x.Bit = b)
-                    If Modus = "plan" Then Send("[Event ZnUpdate " & f.X & ";" & f.Y & ";" & If(Kontakt(m, b), 8, 0) & "]")
+                Dim Modul As Integer = CInt(Val(Worte(1)))
+                Dim Bit As Integer = CInt(Val(Worte(2)))
+                If Modul < 1 Or Modul > RmkModule Or Bit < 0 Or Bit > 7 Then
+                    Log("-- modules 1.." & RmkModule & ", bits 0..7")
+                    Return
+                End If
+                Rmk(Modul) = Rmk(Modul) Xor (1 << Bit)
+                Dim Zustand As String = " off"
+                If Kontakt(Modul, Bit) Then Zustand = " on"
+                Log("-- contact " & Modul & "." & Bit & Zustand)
+                RmkSenden(Modul)
+                For Each Feld As Feld In Felder
+                    If Feld.Modul = Modul And Feld.Bit = Bit And Modus = "plan" Then
+                        Send("[Event ZnUpdate " & Feld.X & ";" & Feld.Y & ";" & Beleg(Modul, Bit) & "]")
+                    End If
                 Next
             Case "lokadd"
-                If w.Length < 3 Then Log(Hilfe) : Return
-                Dim id = Loks.Max(Function(x) x.ID) + 1
-                NeueLok(id, Sauber(String.Join(" ", w.Skip(1).Take(w.Length - 2))), Val(w(w.Length - 1)), 1, 0, "", 100, "neu", 0, "1,2", "")
-                Send("[Event LokAdd " & LokZeile(FindLok(id)) & "]")
-            Case "stop" : SysGo = False : Send("[Event Stop]")
-            Case "go" : SysGo = True : Send("[Event Go]")
-            Case "auto" : Auto = Val(w(1)) : Send("[Event AutomatikState " & Auto & "]")
+                If Worte.Length < 3 Then
+                    Log(Hilfe)
+                    Return
+                End If
+                Dim ID As Integer = 0                   ' one above the highest
+                For Each Lok As Lok In Loks
+                    If Lok.ID > ID Then ID = Lok.ID
+                Next
+                ID += 1
+                NeueLok(ID, Sauber(String.Join(" ", Worte, 1, Worte.Length - 2)), Val(Worte(Worte.Length - 1)), 1, 0, "", 100, "neu", 0, "1,2", "")
+                Send("[Event LokAdd " & LokZeile(FindLok(ID)) & "]")
+            Case "stop"
+                Strom(False)
+            Case "go"
+                Strom(True)
+            Case "auto"
+                Auto = Val(Worte(1))
+                Send("[Event AutomatikState " & Auto & "]")
             Case "release"
-                For Each a In Arts : a.Route = 0 : Next
+                For Each Artikel As Artikel In Arts
+                    Artikel.Route = 0
+                Next
                 Log("-- all routes free")
             Case "disconnect"
                 Send("[Event Disconnect]")
-                If Cli IsNot Nothing Then Cli.Close()
-            Case "quit" : Environment.Exit(0)
-            Case Else : Log("-- unknown input; type help")
+                If Client IsNot Nothing Then Client.Close()
+            Case "quit"
+                Environment.Exit(0)
+            Case Else
+                Log("-- unknown input; type help")
         End Select
     End Sub
 
-    Function Sauber(s As String) As String    ' keep the frame intact
-        Return s.Replace(";", ",").Replace("|", "/").Replace("[", "(").Replace("]", ")")
+    Function Sauber(ByVal Text As String) As String    ' keep the frame intact
+        Return Text.Replace(";", ",").Replace("|", "/").Replace("[", "(").Replace("]", ")")
     End Function
 
     Sub Konsole()
         Do
-            Dim z = Console.ReadLine()
-            If z Is Nothing Then Return                          ' no standard input: go on without
-            SyncLock Lk
+            Dim Zeile As String = Console.ReadLine()
+            If Zeile Is Nothing Then Return                      ' no standard input: go on without
+            SyncLock Sperre
                 Try
-                    Eingabe(z)
+                    Eingabe(Zeile)
                 Catch ex As Exception
                     Log("-- " & ex.Message)
                 End Try
@@ -519,21 +834,25 @@ Module LordaNiaServer
     End Sub
 
     ' Every 250 ms each locomotive's actual speed moves towards its target while the power is on.
-    Sub Fahren(o As Object)
-        SyncLock Lk
+    Sub Fahren(ByVal Zustand As Object)
+        SyncLock Sperre
             If Not SysGo Then Return
-            For Each l In Loks
-                If l.IstG <> l.SollG Then l.IstG += Math.Max(-100, Math.Min(100, l.SollG - l.IstG)) : LokGeaendert(l)
+            For Each Lok As Lok In Loks
+                If Lok.IstG <> Lok.SollG Then
+                    Lok.IstG += Math.Max(-100, Math.Min(100, Lok.SollG - Lok.IstG))
+                    LokGeaendert(Lok)
+                End If
             Next
         End SyncLock
     End Sub
 #End Region
 
 #Region "Pictures (blank placeholders)"
-    Function Bytes(b As Bitmap, format As ImageFormat) As Byte()
-        Using ms As New MemoryStream
-            b.Save(ms, format) : b.Dispose()
-            Return ms.ToArray()
+    Function Bytes(ByVal Bild As Bitmap, ByVal Bildformat As ImageFormat) As Byte()
+        Using Speicher As New MemoryStream
+            Bild.Save(Speicher, Bildformat)
+            Bild.Dispose()
+            Return Speicher.ToArray()
         End Using
     End Function
 
@@ -541,146 +860,201 @@ Module LordaNiaServer
     ' The off row's background is the colour at (3, 2), which the client turns into its button
     ' colour.
     Function FuncSheet() As Bitmap
-        Dim bmp As New Bitmap(32 * 19 + 1, 38)
-        Using g = Graphics.FromImage(bmp)
-            g.Clear(Color.Magenta)
-            g.FillRectangle(New SolidBrush(Color.FromArgb(255, 190, 0)), 0, 19, bmp.Width, 19)
-            For n = 1 To 31
-                Dim c = Color.FromArgb(40 + n * 53 Mod 200, 40 + n * 97 Mod 200, 40 + n * 31 Mod 200)
-                Dim r As New Rectangle(n * 19 + 5, 4, 10, 10)
-                If n Mod 2 = 0 Then g.DrawEllipse(Pens.LightGray, r) Else g.DrawRectangle(Pens.LightGray, r)
-                r.Offset(0, 19)
-                If n Mod 2 = 0 Then g.FillEllipse(New SolidBrush(c), r) Else g.FillRectangle(New SolidBrush(c), r)
+        Dim Bild As New Bitmap(32 * 19 + 1, 38)
+        Using Grafik As Graphics = Graphics.FromImage(Bild)
+            Grafik.Clear(Color.Magenta)
+            Grafik.FillRectangle(New SolidBrush(Color.FromArgb(255, 190, 0)), 0, 19, Bild.Width, 19)
+            For Nr As Integer = 1 To 31
+                Dim Farbe As Color = Color.FromArgb(40 + Nr * 53 Mod 200, 40 + Nr * 97 Mod 200, 40 + Nr * 31 Mod 200)
+                Dim Rahmen As New Rectangle(Nr * 19 + 5, 4, 10, 10)
+                If Nr Mod 2 = 0 Then Grafik.DrawEllipse(Pens.LightGray, Rahmen) Else Grafik.DrawRectangle(Pens.LightGray, Rahmen)
+                Rahmen.Offset(0, 19)
+                If Nr Mod 2 = 0 Then Grafik.FillEllipse(New SolidBrush(Farbe), Rahmen) Else Grafik.FillRectangle(New SolidBrush(Farbe), Rahmen)
             Next
         End Using
-        Return bmp
+        Return Bild
     End Function
 
-    ' Track symbols: tile (MainType, SubType) of s x s pixels at (m * (s + 1) + 1, st * (s + 1) + 1);
+    ' Track symbols: tile (MainType, SubType) of Groesse x Groesse pixels at
+    ' (MainType * (Groesse + 1) + 1, SubType * (Groesse + 1) + 1);
     ' 24 x 16 tiles, tile (0, 0) is the background. 1 track (- | \ / [ ]), 2..5 switches with the
     ' branch to lower right, upper right, upper left, lower left (state 0 straight, 1 branch),
     ' 6 signal, 7 double slip (4 states), 8 track lock (3), 9 distant signal, 10 uncoupler, 11 lamp.
-    Function TrackSheet(s As Integer) As Bitmap
-        Dim bmp As New Bitmap(24 * (s + 1) + 1, 16 * (s + 1) + 1, PixelFormat.Format24bppRgb)
-        Using g = Graphics.FromImage(bmp)
-            g.Clear(Color.FromArgb(48, 48, 48))
-            For m = 1 To 11
-                For st = 0 To 5
-                    g.ResetTransform()
-                    g.TranslateTransform(m * (s + 1) + 1, st * (s + 1) + 1)
-                    g.SetClip(New Rectangle(0, 0, s, s))
-                    Kachel(g, m, st, s)
-                    g.ResetClip()
+    Function TrackSheet(ByVal Groesse As Integer) As Bitmap
+        Dim Bild As New Bitmap(24 * (Groesse + 1) + 1, 16 * (Groesse + 1) + 1, PixelFormat.Format24bppRgb)
+        Using Grafik As Graphics = Graphics.FromImage(Bild)
+            Grafik.Clear(Color.FromArgb(48, 48, 48))
+            For MainType As Integer = 1 To 11
+                For SubType As Integer = 0 To 5
+                    Grafik.ResetTransform()
+                    Grafik.TranslateTransform(MainType * (Groesse + 1) + 1, SubType * (Groesse + 1) + 1)
+                    Grafik.SetClip(New Rectangle(0, 0, Groesse, Groesse))
+                    Kachel(Grafik, MainType, SubType, Groesse)
+                    Grafik.ResetClip()
                 Next
             Next
         End Using
-        Return bmp
+        Return Bild
     End Function
 
-    Sub Kachel(g As Graphics, m As Integer, st As Integer, s As Integer)
-        Dim c = s / 2.0F, w = Math.Max(1, s \ 6)
-        Dim hell As New Pen(Color.Silver, w), an As New Pen(Color.Yellow, w), aus As New Pen(Color.FromArgb(100, 100, 100), w)
-        Dim L As New PointF(0, c), R As New PointF(s, c), T As New PointF(c, 0), B As New PointF(c, s), Mi As New PointF(c, c)
-        Dim Ecke() = {New PointF(s, s), New PointF(s, 0), New PointF(0, 0), New PointF(0, s)}
+    Sub Kachel(ByVal Grafik As Graphics, ByVal MainType As Integer, ByVal SubType As Integer, ByVal Groesse As Integer)
+        Dim Mitte As Single = Groesse / 2.0F
+        Dim Breite As Integer = Math.Max(1, Groesse \ 6)
+        Dim Hell As New Pen(Color.Silver, Breite)
+        Dim An As New Pen(Color.Yellow, Breite)
+        Dim Aus As New Pen(Color.FromArgb(100, 100, 100), Breite)
+        Dim Links As New PointF(0, Mitte)
+        Dim Rechts As New PointF(Groesse, Mitte)
+        Dim Oben As New PointF(Mitte, 0)
+        Dim Unten As New PointF(Mitte, Groesse)
+        Dim Mittelpunkt As New PointF(Mitte, Mitte)
+        Dim Ecke() As PointF = {New PointF(Groesse, Groesse), New PointF(Groesse, 0), New PointF(0, 0), New PointF(0, Groesse)}
         Dim Marke() As Color = Nothing
-        Select Case m
+        Select Case MainType
             Case 1
-                Select Case st
-                    Case 0 : g.DrawLine(hell, L, R)
-                    Case 1 : g.DrawLine(hell, T, B)
-                    Case 2 : g.DrawLine(hell, Ecke(2), Ecke(0))
-                    Case 3 : g.DrawLine(hell, Ecke(3), Ecke(1))
-                    Case 4 : g.DrawLine(hell, Mi, R) : g.DrawLine(hell, c, c / 2, c, c * 1.5F)
-                    Case 5 : g.DrawLine(hell, L, Mi) : g.DrawLine(hell, c, c / 2, c, c * 1.5F)
+                Select Case SubType
+                    Case 0
+                        Grafik.DrawLine(Hell, Links, Rechts)
+                    Case 1
+                        Grafik.DrawLine(Hell, Oben, Unten)
+                    Case 2
+                        Grafik.DrawLine(Hell, Ecke(2), Ecke(0))
+                    Case 3
+                        Grafik.DrawLine(Hell, Ecke(3), Ecke(1))
+                    Case 4
+                        Grafik.DrawLine(Hell, Mittelpunkt, Rechts)
+                        Grafik.DrawLine(Hell, Mitte, Mitte / 2, Mitte, Mitte * 1.5F)
+                    Case 5
+                        Grafik.DrawLine(Hell, Links, Mittelpunkt)
+                        Grafik.DrawLine(Hell, Mitte, Mitte / 2, Mitte, Mitte * 1.5F)
                 End Select
             Case 2 To 5
-                If st > 1 Then Return
-                g.DrawLine(If(st = 0, an, aus), L, R)
-                g.DrawLine(If(st = 1, an, aus), Mi, Ecke(m - 2))
+                If SubType > 1 Then Return
+                If SubType = 0 Then
+                    Grafik.DrawLine(An, Links, Rechts)
+                    Grafik.DrawLine(Aus, Mittelpunkt, Ecke(MainType - 2))
+                Else
+                    Grafik.DrawLine(Aus, Links, Rechts)
+                    Grafik.DrawLine(An, Mittelpunkt, Ecke(MainType - 2))
+                End If
             Case 7
-                If st > 3 Then Return
-                g.DrawLine(aus, L, R) : g.DrawLine(aus, Ecke(2), Ecke(0))
-                If st = 0 Then g.DrawLine(an, L, R)
-                If st = 1 Then g.DrawLine(an, Ecke(2), Ecke(0))
-                If st = 2 Then g.DrawLine(an, L, Mi) : g.DrawLine(an, Mi, Ecke(0))
-                If st = 3 Then g.DrawLine(an, Ecke(2), Mi) : g.DrawLine(an, Mi, R)
-            Case 6 : Marke = {Color.Red, Color.Lime}
-            Case 8 : Marke = {Color.Red, Color.Yellow, Color.Lime}
-            Case 9 : Marke = {Color.Orange, Color.Lime}
-            Case 10 : Marke = {Color.Gray, Color.Orange}
-            Case 11 : Marke = {Color.DimGray, Color.Yellow}
+                If SubType > 3 Then Return
+                Grafik.DrawLine(Aus, Links, Rechts)
+                Grafik.DrawLine(Aus, Ecke(2), Ecke(0))
+                Select Case SubType
+                    Case 0
+                        Grafik.DrawLine(An, Links, Rechts)
+                    Case 1
+                        Grafik.DrawLine(An, Ecke(2), Ecke(0))
+                    Case 2
+                        Grafik.DrawLine(An, Links, Mittelpunkt)
+                        Grafik.DrawLine(An, Mittelpunkt, Ecke(0))
+                    Case 3
+                        Grafik.DrawLine(An, Ecke(2), Mittelpunkt)
+                        Grafik.DrawLine(An, Mittelpunkt, Rechts)
+                End Select
+            Case 6
+                Marke = New Color() {Color.Red, Color.Lime}
+            Case 8
+                Marke = New Color() {Color.Red, Color.Yellow, Color.Lime}
+            Case 9
+                Marke = New Color() {Color.Orange, Color.Lime}
+            Case 10
+                Marke = New Color() {Color.Gray, Color.Orange}
+            Case 11
+                Marke = New Color() {Color.DimGray, Color.Yellow}
         End Select
-        If Marke Is Nothing OrElse st >= Marke.Length Then Return
-        If m <> 11 Then g.DrawLine(hell, L, R)
-        Using br As New SolidBrush(Marke(st))
-            If m = 8 Or m = 10 Then g.FillRectangle(br, s / 4.0F, s / 8.0F, s / 2.0F, s / 3.0F) Else g.FillEllipse(br, s / 4.0F, 0, s / 2.0F, s / 2.0F)
+        If Marke Is Nothing OrElse SubType >= Marke.Length Then Return
+        If MainType <> 11 Then Grafik.DrawLine(Hell, Links, Rechts)
+        Using Pinsel As New SolidBrush(Marke(SubType))
+            If MainType = 8 Or MainType = 10 Then
+                Grafik.FillRectangle(Pinsel, Groesse / 4.0F, Groesse / 8.0F, Groesse / 2.0F, Groesse / 3.0F)
+            Else
+                Grafik.FillEllipse(Pinsel, Groesse / 4.0F, 0, Groesse / 2.0F, Groesse / 2.0F)
+            End If
         End Using
     End Sub
 
     ' The picture of ZugDirSel: the locomotive across two halves, left half = Dir1, right = Dir2.
-    Function LokBild(l As Lok) As Bitmap
-        Dim bmp As New Bitmap(160, 48)
-        Using g = Graphics.FromImage(bmp)
-            g.FillRectangle(Brushes.LightSteelBlue, 0, 0, 80, 48)
-            g.FillRectangle(Brushes.LightGreen, 80, 0, 80, 48)
-            g.FillRectangle(New SolidBrush(Color.FromArgb(l.ID * 70 Mod 256, 60, 200 - l.ID * 40 Mod 200)), 20, 14, 120, 20)
-            g.FillPolygon(Brushes.Black, {New Point(4, 24), New Point(14, 14), New Point(14, 34)})
-            g.FillPolygon(Brushes.Black, {New Point(156, 24), New Point(146, 14), New Point(146, 34)})
+    Function LokBild(ByVal Lok As Lok) As Bitmap
+        Dim Bild As New Bitmap(160, 48)
+        Using Grafik As Graphics = Graphics.FromImage(Bild)
+            Grafik.FillRectangle(Brushes.LightSteelBlue, 0, 0, 80, 48)
+            Grafik.FillRectangle(Brushes.LightGreen, 80, 0, 80, 48)
+            Grafik.FillRectangle(New SolidBrush(Color.FromArgb(Lok.ID * 70 Mod 256, 60, 200 - Lok.ID * 40 Mod 200)), 20, 14, 120, 20)
+            Grafik.FillPolygon(Brushes.Black, New Point() {New Point(4, 24), New Point(14, 14), New Point(14, 34)})
+            Grafik.FillPolygon(Brushes.Black, New Point() {New Point(156, 24), New Point(146, 14), New Point(146, 34)})
         End Using
-        Return bmp
+        Return Bild
     End Function
 #End Region
 
-    Sub Serve(c As TcpClient)
-        SyncLock Lk
-            Cli = c : Strm = c.GetStream()
-            Modus = "" : RmkStart = 0 : RmkAnz = 0 : TasksOn = False : SymBytes = Nothing
+    Sub Serve(ByVal Verbindung As TcpClient)
+        SyncLock Sperre
+            Client = Verbindung
+            Datenstrom = Verbindung.GetStream()
+            Modus = ""
+            RmkStart = 0
+            RmkAnz = 0
+            TasksOn = False
+            SymBytes = Nothing
             Send("[Reply Connect " & ServerName & "]")
         End SyncLock
-        Dim dec = Encoding.UTF8.GetDecoder(), buf(8191) As Byte, chars(8192) As Char, rest As New StringBuilder
+        Dim Dekoder As Decoder = Encoding.UTF8.GetDecoder()
+        Dim ReadStream(8191) As Byte
+        Dim Zeichen(8192) As Char
+        Dim Nachricht As New StringBuilder
         Do
-            Dim n As Integer
+            Dim Gelesen As Integer
             Try
-                n = c.GetStream().Read(buf, 0, buf.Length)
+                Gelesen = Verbindung.GetStream().Read(ReadStream, 0, ReadStream.Length)
             Catch
-                n = 0
+                Gelesen = 0
             End Try
-            If n <= 0 Then Exit Do
-            rest.Append(chars, 0, dec.GetChars(buf, 0, n, chars, 0))
+            If Gelesen <= 0 Then Exit Do
+            Nachricht.Append(Zeichen, 0, Dekoder.GetChars(ReadStream, 0, Gelesen, Zeichen, 0))
             Do
-                Dim t = rest.ToString(), a = t.IndexOf("["c), e = If(a >= 0, t.IndexOf("]"c, a), -1)
-                If e < 0 Then Exit Do
-                rest.Remove(0, e + 1)
-                Log("<< " & t.Substring(a, e - a + 1))
-                SyncLock Lk
+                Dim MyMessage As String = Nachricht.ToString()
+                Dim AktPos As Integer = MyMessage.IndexOf("["c)
+                Dim Pos2 As Integer = -1
+                If AktPos >= 0 Then Pos2 = MyMessage.IndexOf("]"c, AktPos)
+                If Pos2 < 0 Then Exit Do
+                Nachricht.Remove(0, Pos2 + 1)
+                Dim Eintrag As String = MyMessage.Substring(AktPos, Pos2 - AktPos + 1)
+                Log("<< " & Eintrag)
+                SyncLock Sperre
                     Try
-                        Handle(t.Substring(a, e - a + 1))
+                        Handle(Eintrag)
                     Catch ex As Exception
                         Log("-- error: " & ex.Message)
                     End Try
                 End SyncLock
             Loop
         Loop
-        SyncLock Lk
-            Strm = Nothing : Cli = Nothing : Modus = ""
+        SyncLock Sperre
+            Datenstrom = Nothing
+            Client = Nothing
+            Modus = ""
         End SyncLock
-        c.Close()
+        Verbindung.Close()
         Log("-- client gone")
     End Sub
 
-    Sub Main(args As String())
-        Dim port = If(args.Length > 0, CInt(Val(args(0))), 5555)
+    Sub Main(ByVal args As String())
+        Dim Port As Integer = 5555
+        If args.Length > 0 Then Port = CInt(Val(args(0)))
         Layout()
-        Dim listener As New TcpListener(IPAddress.Loopback, port)
-        listener.Start()
-        Log("-- " & ServerName & " on 127.0.0.1:" & port & "; type help")
-        Dim t As New Thread(AddressOf Konsole) With {.IsBackground = True}
-        t.Start()
+        Dim Listener As New TcpListener(IPAddress.Loopback, Port)
+        Listener.Start()
+        Log("-- " & ServerName & " on 127.0.0.1:" & Port & "; type help")
+        Dim Leser As New Thread(AddressOf Konsole)
+        Leser.IsBackground = True
+        Leser.Start()
         Rampe = New Timer(AddressOf Fahren, Nothing, 250, 250)
         Do
-            Dim c = listener.AcceptTcpClient()
-            Log("-- client " & c.Client.RemoteEndPoint.ToString())
-            Serve(c)
+            Dim Verbindung As TcpClient = Listener.AcceptTcpClient()
+            Log("-- client " & Verbindung.Client.RemoteEndPoint.ToString())
+            Serve(Verbindung)
         Loop
     End Sub
 
