@@ -38,6 +38,7 @@ Partial Public Class WDPRemoteControlPDA
         Dim NDaten() As String
         Dim Daten As String
         Dim Eintrag As String
+        Dim MyMessage As String = Nachricht
         Dim ChkSum As String
         Dim RDataLength As Integer
 
@@ -47,7 +48,7 @@ Partial Public Class WDPRemoteControlPDA
 
         Do
             If Not networkStream.DataAvailable Then
-                Exit Sub
+                Exit Do
             End If
 
             Try
@@ -58,7 +59,7 @@ Partial Public Class WDPRemoteControlPDA
                         networkStream.Read(ReadStream, 0, _
                         CInt(myTcpClient.ReceiveBufferSize))
 
-                    Dim MyMessage As String = _
+                    MyMessage = _
                         Nachricht & Encoding.UTF8.GetString(ReadStream, _
                         0, numberOfBytesRead)
 
@@ -68,7 +69,7 @@ Partial Public Class WDPRemoteControlPDA
                             Pos2 = InStr(AktPos + 1, MyMessage, "]", CompareMethod.Text)
                             If Pos2 > 0 Then
                                 Eintrag = Mid(MyMessage, AktPos, Pos2 - AktPos + 1)
-                                SpacePos = InStr(AktPos, Eintrag, " ", CompareMethod.Binary)
+                                SpacePos = InStr(1, Eintrag, " ", CompareMethod.Binary)
                                 If SpacePos > 0 Then
                                     KeyWord = Mid(Eintrag, 2, SpacePos - 2)
                                     SpacePos2 = InStr(SpacePos + 1, Eintrag, " ", CompareMethod.Binary)
@@ -133,7 +134,7 @@ Partial Public Class WDPRemoteControlPDA
                                                 'Dispose alter bild, da es speicherplatz belegt
                                                 If Not nZugDirSelDlg.picLok.Image Is Nothing Then
                                                     nZugDirSelDlg.picLok.Image.Dispose()
-                                                    nZugDirSelDlg.picLok = Nothing
+                                                    nZugDirSelDlg.picLok.Image = Nothing
                                                     GC.Collect()
                                                 End If
 
@@ -215,7 +216,7 @@ Partial Public Class WDPRemoteControlPDA
                                                         With Plan(Val(PlanDaten(0)), Val(PlanDaten(1)))
                                                             .Kenn = PlanDaten(2)
                                                             .MainType = Val(PlanDaten(3))
-                                                            .SubType = Val(PlanDaten(4))
+                                                            If UBound(PlanDaten) >= 4 Then .SubType = Val(PlanDaten(4)) Else .SubType = 0
                                                             If UBound(PlanDaten) >= 5 Then
                                                                 .Text = PlanDaten(5)
                                                             End If
@@ -649,6 +650,8 @@ Partial Public Class WDPRemoteControlPDA
                     Timer1.Enabled = False
                 End If
             Catch ex As Exception
+                ' The messages after the one that failed are kept for the next read.
+                Nachricht = Mid(MyMessage, Pos2 + 1)
                 MsgBox(ex.StackTrace.ToString)
             End Try
             Exit Sub

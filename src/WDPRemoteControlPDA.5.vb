@@ -446,9 +446,10 @@ Partial Public Class WDPRemoteControlPDA
     ''' <summary>
     ''' G 0..1000 becomes a fractional speed step 0..28, interpolated between neighbouring measuring
     ''' points. Example: G 520 gives step 14.56, so point 14 plus 0.56 of the gap to point 15.
-    ''' AktLok must not be Nothing here; unlike SpeedtoG there is no check.
+    ''' With no loco selected, as in SpeedtoG, the speed is 0.
     ''' </summary>
     Private Function GtoSpeed(ByVal AktLok As ListElement, ByVal G As Integer) As Single
+        If AktLok Is Nothing Then Return 0
         Dim dFahrstufe As Single = CSng(G) * 28 / 1000
         If dFahrstufe < 0 Then dFahrstufe = 0
         Dim Diff As Single

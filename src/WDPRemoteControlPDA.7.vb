@@ -158,6 +158,11 @@ Partial Public Class WDPRemoteControlPDA
                     bB.Dispose()
                     fT.Dispose()
                     fS.Dispose()
+                    pW.Dispose()
+                    pB.Dispose()
+                    bR.Dispose()
+                    bW.Dispose()
+                    attrib.Dispose()
 
                 End With
             End Using
@@ -374,14 +379,13 @@ Partial Public Class WDPRemoteControlPDA
             ' A value of 0 or more marks a pressed key. It is reset to -1 after the release so
             ' MaUp is sent only once.
             If MaSchaltIndex >= 0 Then
-                If MaListAktuell Is Nothing Then
-                    Exit Sub
+                ' This guards against the list having shrunk or been cleared since the key was
+                ' pressed; the key index is reset either way.
+                If Not MaListAktuell Is Nothing AndAlso MaSchaltIndex <= UBound(MaListAktuell) Then
+                    Me.Send("[Command MaUp " & Format(MaListAktuell(MaSchaltIndex).x, "") & ";" & Format(MaListAktuell(MaSchaltIndex).y, "") & "]")
+                    MaListAktuell(MaSchaltIndex).Down = False
+                    ReDrawMaSchalt(MaSchaltIndex)
                 End If
-                ' This guards against the list having shrunk since the key was pressed.
-                If MaSchaltIndex > UBound(MaListAktuell) Then Exit Sub
-                Me.Send("[Command MaUp " & Format(MaListAktuell(MaSchaltIndex).x, "") & ";" & Format(MaListAktuell(MaSchaltIndex).y, "") & "]")
-                MaListAktuell(MaSchaltIndex).Down = False
-                ReDrawMaSchalt(MaSchaltIndex)
                 MaSchaltIndex = -1
 
             End If

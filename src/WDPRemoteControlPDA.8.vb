@@ -114,6 +114,8 @@ Partial Public Class WDPRemoteControlPDA
                 offSetY = VScrollBar1.Value
             End If
 
+            farb.Dispose()
+            planAttrib.Dispose()
             Exit Sub
         End If
 
@@ -171,6 +173,10 @@ Partial Public Class WDPRemoteControlPDA
         brush.Dispose()
         font.Dispose()
         f.Dispose()
+        attrib.Dispose()
+        bitMap.Dispose()
+        bitMap2.Dispose()
+        bitMap3.Dispose()
         picKeyB.Invalidate()
     End Sub
 
@@ -541,8 +547,9 @@ Partial Public Class WDPRemoteControlPDA
 
             For i = 1 To UBound(MAList)
                 ' Matches entries that start with the text, or contain it right after a space.
-                ' Characters such as *, ?, # and [ in the text act as Like patterns.
-                If MAList(i).toString Like UCase(txtSucheKeyB.Text) & "*" Or MAList(i).toString Like "* " & UCase(txtSucheKeyB.Text) & "*" Then
+                ' Characters such as *, ? and # in the text act as Like patterns; [ is taken as
+                ' itself, written [[] in the pattern.
+                If MAList(i).toString Like UCase(txtSucheKeyB.Text).Replace("[", "[[]") & "*" Or MAList(i).toString Like "* " & UCase(txtSucheKeyB.Text).Replace("[", "[[]") & "*" Then
                     nextEntry = nextEntry + 1
                     ReDim Preserve MaFilterList(nextEntry)
                     MaFilterList(nextEntry) = MAList(i)

@@ -224,7 +224,7 @@ Partial Public Class WDPRemoteControlPDA
     Private Sub txtSucheLok_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtSucheLok.TextChanged
         If txtSucheLok.Text = "" Or LokListe Is Nothing Then Exit Sub
         For Index As Integer = 0 To UBound(LokListe)
-            If UCase(LokListe(Index).ToString) Like UCase(txtSucheLok.Text) & "*" Or UCase(LokListe(Index).ToString) Like "* " & UCase(txtSucheLok.Text) & "*" Then
+            If UCase(LokListe(Index).ToString) Like UCase(txtSucheLok.Text).Replace("[", "[[]") & "*" Or UCase(LokListe(Index).ToString) Like "* " & UCase(txtSucheLok.Text).Replace("[", "[[]") & "*" Then
                 cmbLoks.SelectedIndex = Index
                 Exit For
             End If

@@ -72,6 +72,9 @@ Partial Public Class WDPRemoteControlPDA
 
                 F = Font12
 
+                ' The brushes of the cell drawn before are released before new ones are made.
+                If Not brushBack Is Nothing Then brushBack.Dispose()
+                If Not brushText Is Nothing Then brushText.Dispose()
                 ' X and Z markers are shown white on red. On multi-cell types a space is put
                 ' between the letter and the arrow.
                 If s = "X" Or s = "Z" Or s = "X>" Or s = "Z>" Or s = "<X" Or s = "<Z" Then
@@ -274,6 +277,7 @@ Partial Public Class WDPRemoteControlPDA
                 ' For 90, 270, 45 and 315 degrees the drawing origin is moved by one cell, or by
                 ' one cell divided by the square root of 2.
                 sourceImageGraphics.DrawString(Mid$(.Text, 10), F, BrushSW, X * ZoomFaktor + IIf(pw = 270, ZoomFaktor, 0) + IIf(pw = 315, ZoomFaktor / Sqrt(2), 0), Y * ZoomFaktor + IIf(pw = 90, ZoomFaktor, 0) + IIf(pw = 45, ZoomFaktor / Sqrt(2), 0), sf2)
+                F.Dispose()
 
             ElseIf .MainType = 4010 Or .MainType = 4020 Then  ''AutoText  STD=4000 OFF=4010 ON=400 Rot Grün
                 R.Left = CInt(X * ZoomFaktor)

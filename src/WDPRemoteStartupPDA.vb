@@ -211,7 +211,7 @@ Public Class WDPRemoteStartupPDA
     End Sub
     Private Sub picBackGround_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picBackGround.MouseDown
         ' A tap in the top-right area where the exit icon is drawn closes the form.
-        If e.X > picExit.Left And e.Y < picExit.Height + picExit.Height Then Me.Close()
+        If e.X > picExit.Left And e.Y < picExit.Top + picExit.Height Then Me.Close()
     End Sub
     Private Sub picBackGround_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picBackGround.Paint
         Dim myBrush As New SolidBrush(Color.White)
@@ -239,6 +239,10 @@ Public Class WDPRemoteStartupPDA
         Using g As Graphics = Graphics.FromImage(bm)
             g.DrawImage(My.Resources.FarbVerlauf5, rectSource, rectDest, System.Drawing.GraphicsUnit.Pixel)
         End Using
+        If Me.picBackGround.Image IsNot Nothing Then
+            ' The bitmap of the previous size is released.
+            picBackGround.Image.Dispose()
+        End If
         Me.picBackGround.Image = bm
         ' Horizontal centring, for example a form 240 wide and a control 100 wide gives Left 70.
         Me.Label2.Left = Me.Width / 2 - Me.Label2.Width / 2

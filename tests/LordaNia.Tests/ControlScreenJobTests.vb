@@ -27,6 +27,8 @@ Public Class ControlScreenJobTests
             Assert.True(c.txtSucheKeyB.Visible)
             c.txtSucheKeyB.Text = "sig"
             Assert.Equal("S2", KeyNames(c))
+            c.txtSucheKeyB.Text = "["
+            Assert.Equal("", KeyNames(c))
             c.txtSucheKeyB.Text = "vor"
             Assert.Equal("V1,V2", KeyNames(c))
             PressKey(c, 1)

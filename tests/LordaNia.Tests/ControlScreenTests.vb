@@ -82,6 +82,10 @@ Public Class ControlScreenTests
                                      Assert.True(c.picDeckIst.Width < c.HIndicatorIst.Width - 2)
                                      Raise(c.picHalt, "OnClick", EventArgs.Empty)
                                      Assert.True(server.Got("<< [Command LokSpeed 1;0]"))
+                                     ' With no locomotive selected, a tap on the dial shows 0.
+                                     c.cmbLoks.SelectedIndex = -1
+                                     Tap(c.picTacho, c.picTacho.Width \ 2, 8)
+                                     Assert.Equal("0", c.lblKMH.Text)
                                  End Sub)
     End Sub
 

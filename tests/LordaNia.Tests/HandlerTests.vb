@@ -140,6 +140,8 @@ Public Class HandlerTests
                                      Assert.Equal(3L, CType(c.cmbLoks.SelectedItem, ListElement).ID)
                                      c.txtSucheLok.Text = "10"
                                      Assert.Equal(2L, CType(c.cmbLoks.SelectedItem, ListElement).ID)
+                                     c.txtSucheLok.Text = "["
+                                     Assert.Equal(2L, CType(c.cmbLoks.SelectedItem, ListElement).ID)
                                      Raise(c.txtSucheLok, "OnKeyPress", New KeyPressEventArgs(Chr(13)))
                                      Assert.False(c.txtSucheLok.Visible)
                                  End Sub)
