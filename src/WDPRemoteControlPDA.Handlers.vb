@@ -54,8 +54,8 @@ Partial Public Class WDPRemoteControlPDA
             KeyBStartY = e.Y
         Else
             ' Same rows as RefreshKeyB draws.
-            Dim LineHeight As Integer = tabKeyB.Height / 28 * (96 / TransformFactor)
-            Dim Index As Integer = Int(e.Y / (tabKeyB.Height / LineHeight)) + ScrollValue()
+            Dim Lines As Integer = tabKeyB.Height / 28 * (96 / TransformFactor)
+            Dim Index As Integer = Int(e.Y / (tabKeyB.Height / Lines)) + ScrollValue()
             If Index > UBound(MaListAktuell) OrElse MaListAktuell(Index) Is Nothing Then Exit Sub
             Tastatur.Vibrate(50)
             MaSchaltIndex = Index

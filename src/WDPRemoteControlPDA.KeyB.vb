@@ -119,21 +119,21 @@ Partial Public Class WDPRemoteControlPDA
             Exit Sub
         End If
 
-        Dim LineHeight As Integer
-        Dim LineCount As Integer
+        Dim Lines As Integer
+        Dim Line As Integer
         ' This is the number of list lines that fit: 28 pixels each at 96 DPI, scaled by
         ' TransformFactor. Example: height 560 at TransformFactor 192 gives 560 / 28 * 0.5 = 10
-        ' lines, so y_z = 56 pixels per line.
-        LineHeight = tabKeyB.Height / 28 * (96 / TransformFactor)
-        Dim y_z As Double = tabKeyB.Height / LineHeight
+        ' lines, so LineHeight = 56 pixels per line.
+        Lines = tabKeyB.Height / 28 * (96 / TransformFactor)
+        Dim LineHeight As Double = tabKeyB.Height / Lines
 
 
         On Error Resume Next
 
         Dim pen As New System.Drawing.Pen(Color.White)
-        Dim fontsize As Single
+        Dim Scale As Single
         ' Scale for symbols and buttons: 1 at 96 DPI, 2 at 192. The font stays at 8 points.
-        fontsize = TransformFactor() / 96
+        Scale = TransformFactor() / 96
         Dim font As New System.Drawing.Font("Arial", 8, Drawing.FontStyle.Regular)
         Dim brush As New System.Drawing.SolidBrush(Color.White)
         Dim f As New Drawing.StringFormat
@@ -151,19 +151,19 @@ Partial Public Class WDPRemoteControlPDA
 
         Using g As Graphics = Graphics.FromImage(picKeyB.Image)
             g.DrawImage(picBackGround.Image, New Rectangle(0, 0, tabKeyB.Width, tabKeyB.Height), New Rectangle(0, 0, picBackGround.Width, picBackGround.Height), GraphicsUnit.Pixel)
-            For LineCount = 0 To LineHeight - 1
+            For Line = 0 To Lines - 1
                 If MaListAktuell Is Nothing Then Exit For
                 ' Visible rows start at list index ScrollValue().
-                If LineCount + ScrollValue() > UBound(MaListAktuell) Then Exit For
+                If Line + ScrollValue() > UBound(MaListAktuell) Then Exit For
                 ' Each entry has two text rows half a line high. The width leaves room for the
                 ' scroll bar and the symbol column.
-                g.DrawString(MaListAktuell(LineCount + ScrollValue()).Zeile1, font, brush, New RectangleF(3, y_z / 4 * 0 + LineCount * y_z, tabKeyB.Width - VScrollBar1.Width - (3 * 16 * fontsize) - 3, y_z / 2), f)
-                g.DrawString(MaListAktuell(LineCount + ScrollValue()).Zeile2, font, brush, New RectangleF(3, y_z / 4 * 2 + LineCount * y_z, tabKeyB.Width - VScrollBar1.Width - (3 * 16 * fontsize) - 3, y_z / 2), f)
-                MaSchaltDraw(LineCount, fontsize, y_z, g, attrib, bitMap2, bitMap3, bitMap)
-                If LineCount > 0 Then
-                    g.DrawLine(pen, 0, CSng(LineCount * y_z), CSng(tabKeyB.Width - VScrollBar1.Width), CSng(LineCount * y_z))
+                g.DrawString(MaListAktuell(Line + ScrollValue()).Zeile1, font, brush, New RectangleF(3, LineHeight / 4 * 0 + Line * LineHeight, tabKeyB.Width - VScrollBar1.Width - (3 * 16 * Scale) - 3, LineHeight / 2), f)
+                g.DrawString(MaListAktuell(Line + ScrollValue()).Zeile2, font, brush, New RectangleF(3, LineHeight / 4 * 2 + Line * LineHeight, tabKeyB.Width - VScrollBar1.Width - (3 * 16 * Scale) - 3, LineHeight / 2), f)
+                MaSchaltDraw(Line, Scale, LineHeight, g, attrib, bitMap2, bitMap3, bitMap)
+                If Line > 0 Then
+                    g.DrawLine(pen, 0, CSng(Line * LineHeight), CSng(tabKeyB.Width - VScrollBar1.Width), CSng(Line * LineHeight))
                 End If
-                If LineCount + ScrollValue() + 1 > UBound(MaListAktuell) Then Exit For
+                If Line + ScrollValue() + 1 > UBound(MaListAktuell) Then Exit For
             Next
 
         End Using
@@ -182,7 +182,7 @@ Partial Public Class WDPRemoteControlPDA
 
     Private Sub ReDrawMaSchalt(ByVal Index As Integer)
         Dim i As Integer
-        Dim LineHeight As Integer
+        Dim Lines As Integer
 
         ' Index is a list position and i is its row on screen. Rows scrolled out above or below,
         ' and indexes past the list end, are not drawn.
@@ -190,35 +190,35 @@ Partial Public Class WDPRemoteControlPDA
 
         If i < 0 Then Exit Sub
 
-        Dim fontsize As Single
-        fontsize = TransformFactor() / 96
+        Dim Scale As Single
+        Scale = TransformFactor() / 96
 
         ' This must match the line count in RefreshKeyB, or the row is redrawn somewhere other
         ' than where the list drew it.
-        LineHeight = tabKeyB.Height / 28 * (96 / TransformFactor)
-        If i > LineHeight - 1 Then Exit Sub
+        Lines = tabKeyB.Height / 28 * (96 / TransformFactor)
+        If i > Lines - 1 Then Exit Sub
 
         If Index > UBound(MaListAktuell) Then Exit Sub
-        Dim y_z As Double = tabKeyB.Height / LineHeight
+        Dim LineHeight As Double = tabKeyB.Height / Lines
         Dim attrib As New System.Drawing.Imaging.ImageAttributes
         attrib.SetColorKey(Color.Magenta, Color.Magenta)
 
         Using g As Graphics = Graphics.FromImage(picKeyB.Image)
-            MaSchaltDraw(i, fontsize, y_z, g, attrib, My.Resources.butup, My.Resources.butdown, My.Resources.gsym)
+            MaSchaltDraw(i, Scale, LineHeight, g, attrib, My.Resources.butup, My.Resources.butdown, My.Resources.gsym)
         End Using
         ' Refresh repaints at once, so the new state shows before the handler returns.
         picKeyB.Refresh()
     End Sub
-    Private Sub MaSchaltDraw(ByRef i As Integer, ByRef f As Single, ByRef a As Single, ByRef g As Graphics, ByVal attrib As System.Drawing.Imaging.ImageAttributes, ByRef s As Bitmap, ByRef t As Bitmap, ByRef b As Bitmap)
+    Private Sub MaSchaltDraw(ByRef Row As Integer, ByRef Scale As Single, ByRef LineHeight As Single, ByRef g As Graphics, ByVal attrib As System.Drawing.Imaging.ImageAttributes, ByRef ButtonUp As Bitmap, ByRef ButtonDown As Bitmap, ByRef Symbols As Bitmap)
         Dim SX As Integer = 16
         Dim SY As Integer = 1
-        With MaListAktuell(i + ScrollValue())
+        With MaListAktuell(Row + ScrollValue())
             If .Down = False Then
                 ' The 26-pixel button sits one scaled pixel up and left of the 24-pixel symbol,
                 ' framing it.
-                g.DrawImage(My.Resources.butup, New Rectangle(tabKeyB.Width - VScrollBar1.Width - (36 * f) - f, a / 2 + i * a - (12 * f) - f, 26 * f, 26 * f), 0, 0, 26, 26, GraphicsUnit.Pixel, attrib)
+                g.DrawImage(ButtonUp, New Rectangle(tabKeyB.Width - VScrollBar1.Width - (36 * Scale) - Scale, LineHeight / 2 + Row * LineHeight - (12 * Scale) - Scale, 26 * Scale, 26 * Scale), 0, 0, 26, 26, GraphicsUnit.Pixel, attrib)
             Else
-                g.DrawImage(My.Resources.butdown, New Rectangle(tabKeyB.Width - VScrollBar1.Width - (36 * f) - f, a / 2 + i * a - (12 * f) - f, 26 * f, 26 * f), 0, 0, 26, 26, GraphicsUnit.Pixel, attrib)
+                g.DrawImage(ButtonDown, New Rectangle(tabKeyB.Width - VScrollBar1.Width - (36 * Scale) - Scale, LineHeight / 2 + Row * LineHeight - (12 * Scale) - Scale, 26 * Scale, 26 * Scale), 0, 0, 26, 26, GraphicsUnit.Pixel, attrib)
             End If
             ' The sheet cell is picked from Symbolnummer, Kenn and the state StAkt. Cases matching
             ' no branch keep column 16, row 1.
@@ -294,7 +294,7 @@ Partial Public Class WDPRemoteControlPDA
             ' The sheet is a grid of 24 x 24 cells at column SX and row SY. The indices used reach
             ' column 16 and row 4. The symbol is centred vertically in the row, with a half-height
             ' of 12 * f.
-            g.DrawImage(b, New Rectangle(tabKeyB.Width - VScrollBar1.Width - (36 * f), a / 2 + i * a - (12 * f), 24 * f, 24 * f), SX * 24, SY * 24, 24, 24, GraphicsUnit.Pixel, attrib)
+            g.DrawImage(Symbols, New Rectangle(tabKeyB.Width - VScrollBar1.Width - (36 * Scale), LineHeight / 2 + Row * LineHeight - (12 * Scale), 24 * Scale, 24 * Scale), SX * 24, SY * 24, 24, 24, GraphicsUnit.Pixel, attrib)
         End With
     End Sub
     Private Sub tabKeyB_Resize(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles tabKeyB.Resize

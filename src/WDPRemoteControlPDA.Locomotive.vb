@@ -245,7 +245,7 @@ Partial Public Class WDPRemoteControlPDA
         Send("[Command LokSpeed " & Format(CType(cmbLoks.SelectedItem, ListElement).ID) & ";" & TrackSpeedStr & "]")
     End Sub
 
-    Private Sub PictureBox1_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picTacho.MouseDown
+    Private Sub picTacho_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picTacho.MouseDown
         If e.Button = Windows.Forms.MouseButtons.Left Then
             Dim xG As Single = TachoKlickToG(e.X, e.Y)
             SetTacho(Val(xG), IstG)
@@ -259,13 +259,13 @@ Partial Public Class WDPRemoteControlPDA
     ''' Move events reuse the down handler, which acts only while the left button is held. Dragging
     ''' therefore moves the needle without sending; only MouseUp sends a speed.
     ''' </summary>
-    Private Sub PictureBox1_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picTacho.MouseMove
-        PictureBox1_MouseDown(sender, e)
+    Private Sub picTacho_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picTacho.MouseMove
+        picTacho_MouseDown(sender, e)
     End Sub
 
-    Private Sub PictureBox1_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picTacho.MouseUp
+    Private Sub picTacho_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picTacho.MouseUp
         If e.Button = Windows.Forms.MouseButtons.Left Then
-            PictureBox1_MouseDown(sender, e)
+            picTacho_MouseDown(sender, e)
             TrackSpeed = SollG
             SetTrackSpeed()
         End If
@@ -318,7 +318,7 @@ Partial Public Class WDPRemoteControlPDA
     ''' <summary>
     ''' Label positions are laid out for a 106 x 105 image and scaled to the actual size.
     ''' </summary>
-    Private Sub PictureBox1_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picTacho.Paint
+    Private Sub picTacho_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picTacho.Paint
         Dim Font As New Font("Arial", 7, FontStyle.Bold)
         Dim Brush As New SolidBrush(Color.White)
         Dim xFactor As Single = picTacho.Width / 106

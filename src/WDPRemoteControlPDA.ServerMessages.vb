@@ -39,7 +39,7 @@ Partial Public Class WDPRemoteControlPDA
         Dim Daten As String
         Dim Eintrag As String
         Dim MyMessage As String = Nachricht
-        Dim ChkSum As String
+        Dim StreamName As String
         Dim RDataLength As Integer
 
         If BlockStandBy = True Then
@@ -96,12 +96,12 @@ Partial Public Class WDPRemoteControlPDA
                                             Continue Do
                                         End If
 
-                                        ChkSum = Mid(RDaten, SemiPos + 1, SemiPos2 - SemiPos - 1)
-                                        Pos2 = AktPos + Len("[Reply Stream ") + Len(Mid(RDaten, 1, SemiPos - 1)) + 1 + Len(ChkSum) + 1 + CInt(RDataLength)
+                                        StreamName = Mid(RDaten, SemiPos + 1, SemiPos2 - SemiPos - 1)
+                                        Pos2 = AktPos + Len("[Reply Stream ") + Len(Mid(RDaten, 1, SemiPos - 1)) + 1 + Len(StreamName) + 1 + CInt(RDataLength)
                                         RDaten = Mid(RDaten, SemiPos2 + 1, CInt(RDataLength))
                                         Dim BinDaten(-1) As Byte
                                         BinDaten = Convert.FromBase64String(RDaten)
-                                        If ChkSum = "FuncIcons" Then
+                                        If StreamName = "FuncIcons" Then
 
                                             Dim FuncMStream As New MemoryStream(BinDaten)
                                             Dim FuncBmp As New Bitmap(FuncMStream)
@@ -124,11 +124,11 @@ Partial Public Class WDPRemoteControlPDA
                                                 Next
                                             Next
                                             picSymbole.Image = FuncBmp
-                                        ElseIf ChkSum.StartsWith("ZugDirSel") Then
+                                        ElseIf StreamName.StartsWith("ZugDirSel") Then
                                             Dim DataMStream As New MemoryStream(BinDaten)
                                             Dim ImgValue As New Bitmap(DataMStream)
                                             Dim NDirSelect() As String
-                                            NDirSelect = Split(ChkSum, "#")
+                                            NDirSelect = Split(StreamName, "#")
                                             If UBound(NDirSelect) >= 7 Then
                                                 Dim nZugDirSelDlg As New frmZugDirSel
                                                 'Dispose alter bild, da es speicherplatz belegt
@@ -149,14 +149,14 @@ Partial Public Class WDPRemoteControlPDA
                                                 nZugDirSelDlg.ShowDialog()
                                                 nZugDirSelDlg.Dispose()
                                             End If
-                                        ElseIf ChkSum.StartsWith("GbSymbols") And PlanEnabled = True Then
+                                        ElseIf StreamName.StartsWith("GbSymbols") And PlanEnabled = True Then
                                             'Update Progress bar 
                                             If ProgressBar1.Maximum >= ProgressBar1.Value + BinDaten.Length Then
                                                 ProgressBar1.Value += BinDaten.Length
                                             Else
                                                 ProgressBar1.Value = ProgressBar1.Maximum
                                             End If
-                                            If ChkSum = "GbSymbolsStart" Then
+                                            If StreamName = "GbSymbolsStart" Then
                                                 Dim outfile As New FileStream(path + "\gbsymbol.bmp", FileMode.Create)
                                                 Using writer As New BinaryWriter(outfile)
                                                     writer.Write(BinDaten)
@@ -164,7 +164,7 @@ Partial Public Class WDPRemoteControlPDA
                                                 End Using
                                                 outfile.Close()
                                                 Send("[Command GbSymbolsNext]")
-                                            ElseIf ChkSum = "GbSymbolsNext" Then
+                                            ElseIf StreamName = "GbSymbolsNext" Then
                                                 Dim outfile As New FileStream(path + "\gbsymbol.bmp", FileMode.Append)
                                                 Using writer As New BinaryWriter(outfile)
                                                     writer.Write(BinDaten)

@@ -17,8 +17,8 @@ Partial Public Class WDPRemoteControlPDA
     ''' ZoomFaktor 20 cell X=3 covers pixels 60 to 79.
     ''' </summary>
     Private Sub AktualSymbol2(ByVal X As Integer, ByVal Y As Integer, ByVal XPan As Integer, ByVal YPan As Integer, ByRef sourceImageGraphics As Graphics)
-        Dim A As Integer
-        Dim B As Integer
+        Dim BelegFlags As Integer
+        Dim Rand As Integer
         Dim F As Font
         Dim R As RECT
         Dim j As Integer
@@ -26,7 +26,7 @@ Partial Public Class WDPRemoteControlPDA
         Dim txtSiz As SizeF
         Dim BrushSW As Brush
         Dim BwFaktor As Single
-        Dim ZWx, ZWy, pw As Integer
+        Dim StilBits, GroessenStufe, Winkel As Integer
         Dim lf As LogFont
 
         With Plan(XPan, YPan)
@@ -151,26 +151,26 @@ Partial Public Class WDPRemoteControlPDA
                     End If
                 End If
 
-                ' A takes bits 4 to 7 of Beleg. For example, Beleg 24 gives A = 1 and also has bit
+                ' BelegFlags takes bits 4 to 7 of Beleg. For example, Beleg 24 gives 1 and also has bit
                 ' 3 set.
-                A = CInt(.Beleg \ 16) And 15
+                BelegFlags = CInt(.Beleg \ 16) And 15
 
-                ' B is the border width in pixels: 1 below 100 percent, otherwise 2.
-                B = CInt(IIf(Prozent < 100, 1, 2))
+                ' Rand is the border width in pixels: 1 below 100 percent, otherwise 2.
+                Rand = CInt(IIf(Prozent < 100, 1, 2))
 
                 ' When bit 3 of Beleg is set, the cell is filled red. Type 3000 then paints part
-                ' of it white, so a red strip of B pixels or a red half stays visible.
+                ' of it white, so a red strip of Rand pixels or a red half stays visible.
                 If .Beleg And 8 Then
                     sourceImageGraphics.FillRectangle(New SolidBrush(Color.Red), R.Left, R.Top, R.Width, R.Height)
 
-                    If .MainType = 3000 And A And 1 Then ''X
-                        sourceImageGraphics.FillRectangle(New SolidBrush(Color.White), R.Left, R.Top + B, R.Width, R.Height - B)
-                    ElseIf .MainType = 3000 And A And 4 Then ''Z
-                        sourceImageGraphics.FillRectangle(New SolidBrush(Color.White), R.Left, R.Top, R.Width, R.Height - B)
-                    ElseIf .MainType = 3000 And A And 2 Then ''A-Platz
+                    If .MainType = 3000 And BelegFlags And 1 Then ''X
+                        sourceImageGraphics.FillRectangle(New SolidBrush(Color.White), R.Left, R.Top + Rand, R.Width, R.Height - Rand)
+                    ElseIf .MainType = 3000 And BelegFlags And 4 Then ''Z
+                        sourceImageGraphics.FillRectangle(New SolidBrush(Color.White), R.Left, R.Top, R.Width, R.Height - Rand)
+                    ElseIf .MainType = 3000 And BelegFlags And 2 Then ''A-Platz
                         sourceImageGraphics.FillRectangle(New SolidBrush(Color.White), R.Left, R.Top, R.Width \ 2, R.Height)
 
-                    ElseIf .MainType = 3000 And A And 8 Then ''B-Platz
+                    ElseIf .MainType = 3000 And BelegFlags And 8 Then ''B-Platz
                         sourceImageGraphics.FillRectangle(New SolidBrush(Color.White), R.Left + R.Width \ 2, R.Top, R.Width \ 2, R.Height)
                     End If
 
@@ -181,30 +181,30 @@ Partial Public Class WDPRemoteControlPDA
 
                 sf.Alignment = StringAlignment.Center
                 If .MainType = 3000 Then
-                    sourceImageGraphics.FillRectangle(brushBack, R.Left, R.Top + B, R.Width, R.Height - B - B)
+                    sourceImageGraphics.FillRectangle(brushBack, R.Left, R.Top + Rand, R.Width, R.Height - Rand - Rand)
                 ElseIf .MainType = 3001 Or .MainType = 3003 Or .MainType = 3004 Then ''2=links a-platz horizontal
                     ' The inset is applied twice, before and after the fill, so the text sits a
-                    ' further B pixels inside the background.
-                    If A And 2 Then ''A-Platz
-                        R.Width = R.Width - B
+                    ' further Rand pixels inside the background.
+                    If BelegFlags And 2 Then ''A-Platz
+                        R.Width = R.Width - Rand
                         sf.Alignment = StringAlignment.Far
-                    ElseIf A And 8 Then ''B-Platz
-                        R.Left = R.Left + B
+                    ElseIf BelegFlags And 8 Then ''B-Platz
+                        R.Left = R.Left + Rand
                         sf.Alignment = StringAlignment.Near
                     End If
-                    sourceImageGraphics.FillRectangle(brushBack, R.Left, R.Top + B, R.Width, R.Height - B - B)
-                    If A And 2 Then ''A-Platz
-                        R.Width = R.Width - B
-                    ElseIf A And 8 Then ''B-Platz
-                        R.Left = R.Left + B
+                    sourceImageGraphics.FillRectangle(brushBack, R.Left, R.Top + Rand, R.Width, R.Height - Rand - Rand)
+                    If BelegFlags And 2 Then ''A-Platz
+                        R.Width = R.Width - Rand
+                    ElseIf BelegFlags And 8 Then ''B-Platz
+                        R.Left = R.Left + Rand
                     End If
                 Else
-                    If A And 4 Then
-                        sourceImageGraphics.FillRectangle(brushBack, R.Left + B, R.Top, R.Width - B - B, R.Height - B)
-                    ElseIf A And 1 Then
-                        sourceImageGraphics.FillRectangle(brushBack, R.Left + B, R.Top + B, R.Width - B - B, R.Height - B)
+                    If BelegFlags And 4 Then
+                        sourceImageGraphics.FillRectangle(brushBack, R.Left + Rand, R.Top, R.Width - Rand - Rand, R.Height - Rand)
+                    ElseIf BelegFlags And 1 Then
+                        sourceImageGraphics.FillRectangle(brushBack, R.Left + Rand, R.Top + Rand, R.Width - Rand - Rand, R.Height - Rand)
                     Else
-                        sourceImageGraphics.FillRectangle(brushBack, R.Left + B, R.Top, R.Width - B - B, R.Height)
+                        sourceImageGraphics.FillRectangle(brushBack, R.Left + Rand, R.Top, R.Width - Rand - Rand, R.Height)
                     End If
                 End If
 
@@ -224,10 +224,10 @@ Partial Public Class WDPRemoteControlPDA
                         ' The measured height is used across the cell and the measured width along
                         ' it, because this text runs vertically.
                         txtSiz = sourceImageGraphics.MeasureString(s, FontVert)
-                        If A And 4 Then ''Unten offen
-                            sourceImageGraphics.DrawString(s, FontVert, brushText, CSng(R.Left + ((R.Width / 2) - (txtSiz.Height / 2))), CSng(R.Bottom - (B * 2)), sf2)
-                        ElseIf A And 1 Then ''Links offen
-                            sourceImageGraphics.DrawString(s, FontVert, brushText, CSng(R.Left + ((R.Width / 2) - (txtSiz.Height / 2))), CSng(R.Top + (B * 2) + txtSiz.Width), sf2)
+                        If BelegFlags And 4 Then ''Unten offen
+                            sourceImageGraphics.DrawString(s, FontVert, brushText, CSng(R.Left + ((R.Width / 2) - (txtSiz.Height / 2))), CSng(R.Bottom - (Rand * 2)), sf2)
+                        ElseIf BelegFlags And 1 Then ''Links offen
+                            sourceImageGraphics.DrawString(s, FontVert, brushText, CSng(R.Left + ((R.Width / 2) - (txtSiz.Height / 2))), CSng(R.Top + (Rand * 2) + txtSiz.Width), sf2)
                         Else
                             sourceImageGraphics.DrawString(s, FontVert, brushText, CSng(R.Left + (R.Width / 2) - ((txtSiz.Height) / 2)), CSng(R.Bottom - (R.Height / 2) + ((txtSiz.Width) / 2)), sf2)
                         End If
@@ -238,20 +238,20 @@ Partial Public Class WDPRemoteControlPDA
                 ' SubType packs three fields: bits 0 to 12 hold the style, bits 13 to 18 the size
                 ' step, and the bits from 19 up the angle in degrees. For example, 90*524288 +
                 ' 5*8192 + 700 gives weight 700, size step 5 and 90 degrees.
-                ZWx = .SubType And 8191
-                ' ZWx holds only bits of the low 13, so subtracting it from 524287 clears exactly
+                StilBits = .SubType And 8191
+                ' StilBits holds only bits of the low 13, so subtracting it from 524287 clears exactly
                 ' those bits. This leaves bits 13 to 18.
-                ZWy = .SubType And (524287 - ZWx)
-                pw = .SubType - ZWy - ZWx
-                ZWy = ZWy / 8192
-                pw = pw / 524288
+                GroessenStufe = .SubType And (524287 - StilBits)
+                Winkel = .SubType - GroessenStufe - StilBits
+                GroessenStufe = GroessenStufe / 8192
+                Winkel = Winkel / 524288
                 lf = New LogFont
                 BwFaktor = TransformFactor() / 96
                 ' A larger size step gives a smaller font. With ZoomStufe 20, ZoomFaktor 20 and
                 ' size step 5, the result is Fix(43*1.2) = 51.
-                lf.Height = CInt(Fix((0 - ZWy + ZoomStufe + 28) * 12 / 10 * ZoomFaktor / ZoomStufe))
+                lf.Height = CInt(Fix((0 - GroessenStufe + ZoomStufe + 28) * 12 / 10 * ZoomFaktor / ZoomStufe))
                 ' LogFont angles are given in tenths of a degree.
-                lf.Escapement = pw * 10
+                lf.Escapement = Winkel * 10
                 If lf.Escapement = 900 Then lf.Escapement = 906
                 If lf.Escapement = 2700 Then lf.Escapement = 2706
                 lf.Orientation = lf.Escapement
@@ -262,13 +262,13 @@ Partial Public Class WDPRemoteControlPDA
                 lf.Quality = LogFontQuality.ClearType
                 lf.PitchAndFamily = LogFontPitchAndFamily.Default
 
-                If ZWx And 1024 Then lf.Italic = 255
-                If ZWx And 2048 Then lf.Underline = 255
-                If ZWx And 4096 Then lf.StrikeOut = 255
+                If StilBits And 1024 Then lf.Italic = 255
+                If StilBits And 2048 Then lf.Underline = 255
+                If StilBits And 4096 Then lf.StrikeOut = 255
 
                 ' Bits 0 to 9 give the font weight, and bits 10 to 12 give italic, underline and
                 ' strikeout.
-                lf.Weight = CType(ZWx And 1023, LogFontWeight) 'Font bold im logfont
+                lf.Weight = CType(StilBits And 1023, LogFontWeight) 'Font bold im logfont
                 F = FontFromLogFont(lf)
 
                 ' Text holds three 3-digit decimal RGB values, then the string to show. For
@@ -276,7 +276,7 @@ Partial Public Class WDPRemoteControlPDA
                 BrushSW = New SolidBrush(System.Drawing.Color.FromArgb(CInt(Val(Mid$(.Text, 1, 3))), CInt(Val(Mid$(.Text, 4, 3))), CInt(Val(Mid$(.Text, 7, 3)))))
                 ' For 90, 270, 45 and 315 degrees the drawing origin is moved by one cell, or by
                 ' one cell divided by the square root of 2.
-                sourceImageGraphics.DrawString(Mid$(.Text, 10), F, BrushSW, X * ZoomFaktor + IIf(pw = 270, ZoomFaktor, 0) + IIf(pw = 315, ZoomFaktor / Sqrt(2), 0), Y * ZoomFaktor + IIf(pw = 90, ZoomFaktor, 0) + IIf(pw = 45, ZoomFaktor / Sqrt(2), 0), sf2)
+                sourceImageGraphics.DrawString(Mid$(.Text, 10), F, BrushSW, X * ZoomFaktor + IIf(Winkel = 270, ZoomFaktor, 0) + IIf(Winkel = 315, ZoomFaktor / Sqrt(2), 0), Y * ZoomFaktor + IIf(Winkel = 90, ZoomFaktor, 0) + IIf(Winkel = 45, ZoomFaktor / Sqrt(2), 0), sf2)
                 F.Dispose()
 
             ElseIf .MainType = 4010 Or .MainType = 4020 Then  ''AutoText  STD=4000 OFF=4010 ON=400 Rot Grün
@@ -332,35 +332,35 @@ Partial Public Class WDPRemoteControlPDA
         Dim MainTyp, SubTyp As Integer
         Dim NeuText As String
         Dim NeuBeleg As Integer
-        Dim A, B, X, Y As Integer
+        Dim XPan, YPan, X, Y As Integer
 
         ' A statement that fails, such as one reading a missing field, is skipped, and execution
         ' goes on with the next line.
         On Error Resume Next
-        Dim a1() As String = NewInfo.Split(CChar(";"))
+        Dim SymbolDaten() As String = NewInfo.Split(CChar(";"))
 
-        A = CInt(Val(a1(0))) : B = CInt(Val(a1(1)))
-        With Plan(A, B)
+        XPan = CInt(Val(SymbolDaten(0))) : YPan = CInt(Val(SymbolDaten(1)))
+        With Plan(XPan, YPan)
 
             If Not BelegOnly Then
-                MainTyp = CInt(Val(a1(3)))
-                SubTyp = CInt(Val(a1(4)))
+                MainTyp = CInt(Val(SymbolDaten(3)))
+                SubTyp = CInt(Val(SymbolDaten(4)))
                 ' Missing text keeps the old text, but a missing Beleg becomes 0.
-                If UBound(a1) >= 5 Then NeuText = a1(5) Else NeuText = .Text
-                If UBound(a1) >= 6 Then NeuBeleg = CInt(Val(a1(6))) Else NeuBeleg = 0
+                If UBound(SymbolDaten) >= 5 Then NeuText = SymbolDaten(5) Else NeuText = .Text
+                If UBound(SymbolDaten) >= 6 Then NeuBeleg = CInt(Val(SymbolDaten(6))) Else NeuBeleg = 0
             Else
                 MainTyp = .MainType
                 SubTyp = .SubType
                 NeuText = .Text
-                NeuBeleg = CInt(Val(a1(2)))
+                NeuBeleg = CInt(Val(SymbolDaten(2)))
                 ' Types 3001 and 3002 span three cells, so the same Beleg is copied to the two
                 ' cells right of or below the head cell.
                 If MainTyp = 3001 Then
-                    Plan(A + 1, B).Beleg = NeuBeleg
-                    Plan(A + 2, B).Beleg = NeuBeleg
+                    Plan(XPan + 1, YPan).Beleg = NeuBeleg
+                    Plan(XPan + 2, YPan).Beleg = NeuBeleg
                 ElseIf MainTyp = 3002 Then
-                    Plan(A, B + 1).Beleg = NeuBeleg
-                    Plan(A, B + 2).Beleg = NeuBeleg
+                    Plan(XPan, YPan + 1).Beleg = NeuBeleg
+                    Plan(XPan, YPan + 2).Beleg = NeuBeleg
                 End If
             End If
             If MainTyp <> .MainType Or _
@@ -373,15 +373,15 @@ Partial Public Class WDPRemoteControlPDA
                 .Text = NeuText
                 .Beleg = NeuBeleg
 
-                X = A - HScrollBar1.Value
-                Y = B - VScrollBar1.Value
+                X = XPan - HScrollBar1.Value
+                Y = YPan - VScrollBar1.Value
                 ' The bounds are inclusive, so a last row or column that is only partly visible is
                 ' still drawn.
                 If X >= 0 And X <= tabKeyB.Width / ZoomFaktor Then
                     If Y >= 0 And Y <= tabKeyB.Height / ZoomFaktor Then
                         ' Drawing goes into the cached layout image, not onto the screen directly.
                         Using G As Graphics = Graphics.FromImage(picKeyB.Image)
-                            AktualSymbol2(X, Y, A, B, G)
+                            AktualSymbol2(X, Y, XPan, YPan, G)
                         End Using
                     End If
                 End If

@@ -234,10 +234,10 @@ Public Class WDPRemoteStartupPDA
         ' The gradient resource is stretched over the whole form area into a 32-bit bitmap of the
         ' form's size.
         Dim bm As New Bitmap(Me.Width, Me.Height, Imaging.PixelFormat.Format32bppRgb)
-        Dim rectSource As New Rectangle(0, 0, Me.Width, Me.Height)
-        Dim rectDest As New Rectangle(0, 0, My.Resources.FarbVerlauf5.Width, My.Resources.FarbVerlauf5.Height)
+        Dim rectDest As New Rectangle(0, 0, Me.Width, Me.Height)
+        Dim rectSource As New Rectangle(0, 0, My.Resources.FarbVerlauf5.Width, My.Resources.FarbVerlauf5.Height)
         Using g As Graphics = Graphics.FromImage(bm)
-            g.DrawImage(My.Resources.FarbVerlauf5, rectSource, rectDest, System.Drawing.GraphicsUnit.Pixel)
+            g.DrawImage(My.Resources.FarbVerlauf5, rectDest, rectSource, System.Drawing.GraphicsUnit.Pixel)
         End Using
         If Me.picBackGround.Image IsNot Nothing Then
             ' The bitmap of the previous size is released.
@@ -277,7 +277,7 @@ Public Class WDPRemoteStartupPDA
     End Sub
     Private Sub picExit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles picExit.Click
     End Sub
-    Private Sub MenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuGplan.Click
+    Private Sub mnuGplan_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuGplan.Click
     End Sub
     Private Sub cmdClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdClose.Click
         Me.Close()
