@@ -49,12 +49,12 @@ Partial Public Class WDPRemoteControlPDA
             ScrollX = e.X \ ZoomFaktor
             ScrollY = e.Y \ ZoomFaktor
             Scrolling = True
-        ElseIf e.X < tabKeyB.Width - VScrollBar1.Width - 2.5 * My.Resources.schalt.Width * TransformFactor / 96 Then
+        ElseIf e.X < tabKeyB.Width - VScrollBar1.Width - 2.5 * My.Resources.schalt.Width * TransformFactor / OrigDPI Then
             KeyBScroll = True
             KeyBStartY = e.Y
         Else
             ' Same rows as RefreshKeyB draws.
-            Dim Lines As Integer = tabKeyB.Height / 28 * (96 / TransformFactor)
+            Dim Lines As Integer = tabKeyB.Height / 28 * (OrigDPI / TransformFactor)
             Dim Index As Integer = Int(e.Y / (tabKeyB.Height / Lines)) + ScrollValue()
             If Index > UBound(MaListAktuell) OrElse MaListAktuell(Index) Is Nothing Then Exit Sub
             Tastatur.Vibrate(50)

@@ -124,7 +124,7 @@ Partial Public Class WDPRemoteControlPDA
         ' This is the number of list lines that fit: 28 pixels each at 96 DPI, scaled by
         ' TransformFactor. Example: height 560 at TransformFactor 192 gives 560 / 28 * 0.5 = 10
         ' lines, so LineHeight = 56 pixels per line.
-        Lines = tabKeyB.Height / 28 * (96 / TransformFactor)
+        Lines = tabKeyB.Height / 28 * (OrigDPI / TransformFactor)
         Dim LineHeight As Double = tabKeyB.Height / Lines
 
 
@@ -133,7 +133,7 @@ Partial Public Class WDPRemoteControlPDA
         Dim pen As New System.Drawing.Pen(Color.White)
         Dim Scale As Single
         ' Scale for symbols and buttons: 1 at 96 DPI, 2 at 192. The font stays at 8 points.
-        Scale = TransformFactor() / 96
+        Scale = TransformFactor() / OrigDPI
         Dim font As New System.Drawing.Font("Arial", 8, Drawing.FontStyle.Regular)
         Dim brush As New System.Drawing.SolidBrush(Color.White)
         Dim f As New Drawing.StringFormat
@@ -191,11 +191,11 @@ Partial Public Class WDPRemoteControlPDA
         If i < 0 Then Exit Sub
 
         Dim Scale As Single
-        Scale = TransformFactor() / 96
+        Scale = TransformFactor() / OrigDPI
 
         ' This must match the line count in RefreshKeyB, or the row is redrawn somewhere other
         ' than where the list drew it.
-        Lines = tabKeyB.Height / 28 * (96 / TransformFactor)
+        Lines = tabKeyB.Height / 28 * (OrigDPI / TransformFactor)
         If i > Lines - 1 Then Exit Sub
 
         If Index > UBound(MaListAktuell) Then Exit Sub

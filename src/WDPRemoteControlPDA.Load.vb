@@ -447,7 +447,7 @@ Partial Public Class WDPRemoteControlPDA
 
     Private Sub SetZoomFaktor()
         ' Example: ZoomStufe 2, TransformFactor 192 and Prozent 50 give 2 * 2 * 0.5 = 2.
-        WDPRemotePDAModul.ZoomFaktor = WDPRemotePDAModul.ZoomStufe * CDbl(Me.TransformFactor()) / 96 * WDPRemotePDAModul.Prozent / 100
+        WDPRemotePDAModul.ZoomFaktor = WDPRemotePDAModul.ZoomStufe * CDbl(Me.TransformFactor()) / OrigDPI * WDPRemotePDAModul.Prozent / 100
     End Sub
 
     Private Sub SetFonts()

@@ -302,14 +302,14 @@ Partial Public Class WDPRemoteControlPDA
     ''' </summary>
     Private Sub SetTacho(ByVal SollG As Integer, ByVal IstG As Integer)
         Dim Speed As Integer = GtoSpeed(CType(cmbLoks.SelectedItem, ListElement), IstG)
-        Dim winkelIst As Double = Speed / Val(Tacho_4_4)
+        Dim winkelIst As Double = Speed / Tacho_4_4
         winkelIst *= 120
         Speed = GtoSpeed(CType(cmbLoks.SelectedItem, ListElement), SollG)
         lblKMH.Text = Format(Speed, "0")
         ' A target above zero that rounds to 0 is shown as 1, so a moving setting never reads as a
         ' stop.
         If lblKMH.Text = "0" And SollG > 0 Then lblKMH.Text = "1"
-        Dim winkelSoll As Double = Speed / Val(Tacho_4_4)
+        Dim winkelSoll As Double = Speed / Tacho_4_4
         winkelSoll *= 120
         fTacho(0, 120, 8, 52, 0.1, winkelIst, winkelSoll)
         picTacho.Refresh()
@@ -498,11 +498,8 @@ Partial Public Class WDPRemoteControlPDA
         ' Sind wir in der Lokliste ?
         If CurrentTab <> 0 Then Exit Sub
 
-        Dim DigitKey As Integer = -1
-
-
         ' Digital keys ?
-        DigitKey = -1
+        Dim DigitKey As Integer = -1
 
         Select Case e.KeyCode
             Case Windows.Forms.Keys.Up

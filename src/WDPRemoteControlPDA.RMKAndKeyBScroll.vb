@@ -39,7 +39,7 @@ Partial Public Class WDPRemoteControlPDA
                     End If
                     ' For example, at 192 DPI skaliert is 2 and the top margin Randzahl becomes
                     ' 40.
-                    skaliert = TransformFactor() / 96
+                    skaliert = TransformFactor() / OrigDPI
 
                     Randzahl = 20 * skaliert
 
@@ -183,7 +183,7 @@ Partial Public Class WDPRemoteControlPDA
         If PlanEnabled Then Exit Sub
         ' The page size is the number of key rows that fit, at 28 logical pixels per row. For
         ' example, a height of 280 at 96 DPI gives 10, and 560 at 192 DPI also gives 10.
-        Dim ValChange As Double = tabKeyB.Height / 28 * (96 / TransformFactor)
+        Dim ValChange As Double = tabKeyB.Height / 28 * (OrigDPI / TransformFactor)
         VScrollBar1.LargeChange = ValChange
         VScrollBar1.SmallChange = 1
         Dim ValMax As Integer = UBound(MaListAktuell) + 1
@@ -210,7 +210,7 @@ Partial Public Class WDPRemoteControlPDA
     ''' returns at most 14.
     ''' </summary>
     Private Function ScrollValue() As Integer
-        Dim ValChange As Integer = tabKeyB.Height / 28 * (96 / TransformFactor)
+        Dim ValChange As Integer = tabKeyB.Height / 28 * (OrigDPI / TransformFactor)
         Dim Val As Integer
         If VScrollBar1.Value <= UBound(MaListAktuell) - ValChange + 2 Then
             Val = VScrollBar1.Value
@@ -261,9 +261,9 @@ Partial Public Class WDPRemoteControlPDA
                 ScrollX = e.X \ ZoomFaktor
                 ScrollY = e.Y \ ZoomFaktor
             End If
-        ElseIf e.X < tabKeyB.Width - VScrollBar1.Width - 2.5 * My.Resources.schalt.Width * TransformFactor / 96 Then
+        ElseIf e.X < tabKeyB.Width - VScrollBar1.Width - 2.5 * My.Resources.schalt.Width * TransformFactor / OrigDPI Then
             If KeyBScroll Then
-                Dim ValChange As Integer = tabKeyB.Height / 28 * (96 / TransformFactor)
+                Dim ValChange As Integer = tabKeyB.Height / 28 * (OrigDPI / TransformFactor)
                 Dim Faktor As Double = tabKeyB.Height / ValChange
                 ' The dragged distance is converted into rows, negated so that dragging upward
                 ' moves further down the list. For example, a Faktor of 28 and a drag of 60 pixels
@@ -401,7 +401,7 @@ Partial Public Class WDPRemoteControlPDA
     ''' </summary>
     Private Function CheckMaVisible(ByVal Index As Integer)
         If tabKeyB.Visible = False Then Return False
-        Dim ValChange As Integer = tabKeyB.Height / 28 * (96 / TransformFactor)
+        Dim ValChange As Integer = tabKeyB.Height / 28 * (OrigDPI / TransformFactor)
         If Index >= ScrollValue() And Index <= ScrollValue() + ValChange - 1 Then
             Return True
         Else

@@ -24,7 +24,7 @@ Partial Public Class WDPRemoteControlPDA
 
         Dim ReadStream() As Byte = _
             New Byte( _
-                CInt(myTcpClient.ReceiveBufferSize)) {}
+                myTcpClient.ReceiveBufferSize) {}
 
         Dim RMKChanged As Boolean = False
         Dim NewList As Boolean = False
@@ -57,7 +57,7 @@ Partial Public Class WDPRemoteControlPDA
 
                     Dim numberOfBytesRead As Integer = _
                         networkStream.Read(ReadStream, 0, _
-                        CInt(myTcpClient.ReceiveBufferSize))
+                        myTcpClient.ReceiveBufferSize)
 
                     MyMessage = _
                         Nachricht & Encoding.UTF8.GetString(ReadStream, _
@@ -97,10 +97,9 @@ Partial Public Class WDPRemoteControlPDA
                                         End If
 
                                         StreamName = Mid(RDaten, SemiPos + 1, SemiPos2 - SemiPos - 1)
-                                        Pos2 = AktPos + Len("[Reply Stream ") + Len(Mid(RDaten, 1, SemiPos - 1)) + 1 + Len(StreamName) + 1 + CInt(RDataLength)
-                                        RDaten = Mid(RDaten, SemiPos2 + 1, CInt(RDataLength))
-                                        Dim BinDaten(-1) As Byte
-                                        BinDaten = Convert.FromBase64String(RDaten)
+                                        Pos2 = AktPos + Len("[Reply Stream ") + Len(Mid(RDaten, 1, SemiPos - 1)) + 1 + Len(StreamName) + 1 + RDataLength
+                                        RDaten = Mid(RDaten, SemiPos2 + 1, RDataLength)
+                                        Dim BinDaten() As Byte = Convert.FromBase64String(RDaten)
                                         If StreamName = "FuncIcons" Then
 
                                             Dim FuncMStream As New MemoryStream(BinDaten)

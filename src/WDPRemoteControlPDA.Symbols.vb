@@ -25,7 +25,6 @@ Partial Public Class WDPRemoteControlPDA
         Dim s As String
         Dim txtSiz As SizeF
         Dim BrushSW As Brush
-        Dim BwFaktor As Single
         Dim StilBits, GroessenStufe, Winkel As Integer
         Dim lf As LogFont
 
@@ -153,7 +152,7 @@ Partial Public Class WDPRemoteControlPDA
 
                 ' BelegFlags takes bits 4 to 7 of Beleg. For example, Beleg 24 gives 1 and also has bit
                 ' 3 set.
-                BelegFlags = CInt(.Beleg \ 16) And 15
+                BelegFlags = (.Beleg \ 16) And 15
 
                 ' Rand is the border width in pixels: 1 below 100 percent, otherwise 2.
                 Rand = CInt(IIf(Prozent < 100, 1, 2))
@@ -246,7 +245,6 @@ Partial Public Class WDPRemoteControlPDA
                 GroessenStufe = GroessenStufe / 8192
                 Winkel = Winkel / 524288
                 lf = New LogFont
-                BwFaktor = TransformFactor() / 96
                 ' A larger size step gives a smaller font. With ZoomStufe 20, ZoomFaktor 20 and
                 ' size step 5, the result is Fix(43*1.2) = 51.
                 lf.Height = CInt(Fix((0 - GroessenStufe + ZoomStufe + 28) * 12 / 10 * ZoomFaktor / ZoomStufe))

@@ -135,8 +135,6 @@ Partial Public Class WDPRemoteControlPDA
             F_Click(d, New EventArgs())
         ElseIf e1.X > picTacho.Right + picTacho.Left / 4 * 3 Then
             F_Click(h, New EventArgs())
-        ElseIf e1.X > picTacho.Right + picTacho.Left / 4 * 3 Then
-            F_Click(h, New EventArgs())
         ElseIf e1.X > picTacho.Right + picTacho.Left / 2 Then
             F_Click(g, New EventArgs())
         ElseIf e1.X > picTacho.Right + picTacho.Left / 4 * 1 Then
@@ -277,7 +275,7 @@ Partial Public Class WDPRemoteControlPDA
             mBitmap = My.Resources.Stop3
         End If
         ' Example: at 192 DPI the scale is 2, so a 16-pixel icon is drawn 32 pixels wide.
-        Dim Scale As Single = TransformFactor() / 96
+        Dim Scale As Single = TransformFactor() / OrigDPI
         If Not LandScape Then
             'SysStatus
             e.Graphics.DrawImage(mBitmap, New Rectangle(10, CInt(panelTab.Height / 2 - mBitmap.Height / 2 * Scale), mBitmap.Width * Scale, mBitmap.Height * Scale), 0, 0, mBitmap.Width, mBitmap.Height, GraphicsUnit.Pixel, iAttributes)
@@ -383,7 +381,7 @@ Partial Public Class WDPRemoteControlPDA
         Try
 
 
-            If e.Y <= 20 * TransformFactor() / 96 Then
+            If e.Y <= 20 * TransformFactor() / OrigDPI Then
                 If e.X < tabRMK.Width / 2 Then
                     ' Clamps the start to 1. Example: StartModul 5 and Modulzahl 8 gives 1, not
                     ' -3.
@@ -426,8 +424,8 @@ Partial Public Class WDPRemoteControlPDA
         Dim thisHeight As Single
 
         thisHeight = Me.CurrentAutoScaleDimensions.Height
-        If thisHeight < 96 Then
-            thisHeight = 96
+        If thisHeight < OrigDPI Then
+            thisHeight = OrigDPI
         End If
         Return thisHeight
     End Function
