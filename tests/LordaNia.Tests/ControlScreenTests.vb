@@ -1,4 +1,5 @@
-' The control screen's jobs against the stand-in server, through the real forms.
+' The control screen's connection and locomotive tab against the stand-in server, through the real
+' forms.
 Public Class ControlScreenTests
 
     <Fact>

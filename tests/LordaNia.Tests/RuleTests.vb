@@ -1,7 +1,7 @@
 Imports System.Globalization
 Imports System.Threading
 
-' The rules the jobs rest on that run without a form.
+' The rules the screens rest on that run without a form.
 Public Class RuleTests
 
     <Fact>

@@ -1,7 +1,7 @@
 Imports System.Net
 Imports System.Net.Sockets
 
-' The start screen's jobs, through the real start form.
+' What the start screen does, through the real start form.
 Public Class StartScreenTests
 
     <Fact>

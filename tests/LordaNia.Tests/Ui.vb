@@ -94,7 +94,7 @@ Public Module Ui
     End Sub
 
     ''' <summary>
-    ''' Starts the program in a process of its own, as a user does, for the jobs that end it with
+    ''' Starts the program in a process of its own, as a user does, for the tests that end it with
     ''' End; xdotool then clicks in its windows.
     ''' </summary>
     Public Function StartProcess() As Process

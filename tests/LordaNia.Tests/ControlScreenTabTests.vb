@@ -1,8 +1,9 @@
 Imports System.Reflection
 
-' The control screen's jobs through the real forms and dialogs against the stand-in server, whose
-' layout (stubs/Server) gives the articles, train-number fields, routes and contacts used here.
-Public Class ControlScreenJobTests
+' The control screen's key, plan, feedback and task tabs, server messages and exit, through the real
+' forms and dialogs against the stand-in server, whose layout (stubs/Server) gives the articles,
+' train-number fields, routes and contacts used here.
+Public Class ControlScreenTabTests
 
 #Region "Key list (plan mode off)"
     <Fact>
