@@ -40,9 +40,9 @@ Partial Public Class WDPRemoteControlPDA
             Return ""
         End If
 
+        Dim PlatformIDOffset As Integer
+        Dim PlatformIDSize As Integer
         Dim PresetIDOffset As Integer
-        Dim BootPhaseOffset As Integer
-        Dim SizeOfRawData As Integer
         '/* Interpret the data we've been returned */
         '/* Pretty sure all of this is fixed size, but I'm not positive */
         '/* Preset ID, Platform ID and BootPhase should be constant for */
@@ -50,27 +50,27 @@ Partial Public Class WDPRemoteControlPDA
 
         '/* DEVICE_ID is a structure of 5 dwords: */
         '/* dwSize, dwPresetIDOffset, dwPresetIDSize, dwPlatformIDOffset, dwPlatformIDSize */
-        SizeOfRawData = BitConverter.ToInt32(OutBuff, 4)
+        PresetIDOffset = BitConverter.ToInt32(OutBuff, 4)
 
-        PresetIDOffset = BitConverter.ToInt32(OutBuff, 12)
-        BootPhaseOffset = BitConverter.ToInt32(OutBuff, 16)
+        PlatformIDOffset = BitConverter.ToInt32(OutBuff, 12)
+        PlatformIDSize = BitConverter.ToInt32(OutBuff, 16)
 
         Dim out As New System.Text.StringBuilder
 
         '/* Windows CE Guids have 8 byte values last.  Convert to hex. */
 
         out.Append(String.Format("{0:X8}-{1:X4}-{2:X4}-{3:X4}-", _
-                         BitConverter.ToInt32(OutBuff, SizeOfRawData), _
-                         BitConverter.ToInt16(OutBuff, SizeOfRawData + 4), _
-                         BitConverter.ToInt16(OutBuff, SizeOfRawData + 6), _
-                         BitConverter.ToInt16(OutBuff, SizeOfRawData + 8)))
+                         BitConverter.ToInt32(OutBuff, PresetIDOffset), _
+                         BitConverter.ToInt16(OutBuff, PresetIDOffset + 4), _
+                         BitConverter.ToInt16(OutBuff, PresetIDOffset + 6), _
+                         BitConverter.ToInt16(OutBuff, PresetIDOffset + 8)))
 
         '/* last bytes are just big-endian values.  convert to hex. */
 
         Dim i As Integer
         ' Example: 40 at offset 12 and 16 at offset 16 append bytes 40..55, giving 32 hex
         ' characters.
-        For i = PresetIDOffset To PresetIDOffset + BootPhaseOffset - 1
+        For i = PlatformIDOffset To PlatformIDOffset + PlatformIDSize - 1
             out.Append(String.Format("{0:X2}", OutBuff(i)))
         Next
 
