@@ -416,7 +416,7 @@ Partial Public Class WDPRemoteControlPDA
         End Try
     End Sub
     ''' <summary>
-    ''' Returns the form's auto-scale height with 96 as the floor. Callers divide by 96, so the
+    ''' Returns the form's auto-scale height with OrigDPI as the floor. Callers divide by OrigDPI, so the
     ''' scale is never below 1. Example: 192 gives 2.0, and 72 gives 1.0.
     ''' </summary>
     Private Function TransformFactor() As Single
